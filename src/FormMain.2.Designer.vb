@@ -1,0 +1,56 @@
+Partial Class FormMain
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents ButtonSourceConnect As System.Windows.Forms.Button
+    Friend WithEvents CheckedListBoxDataBases As System.Windows.Forms.CheckedListBox
+    Friend WithEvents TextBoxSourceServer As System.Windows.Forms.TextBox
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents lblInstance As System.Windows.Forms.Label
+    Friend WithEvents ComboBoxBackupTypes As System.Windows.Forms.ComboBox
+    Friend WithEvents lblBkType As System.Windows.Forms.Label
+    Friend WithEvents ButtonRefresh As System.Windows.Forms.Button
+    Friend WithEvents HelpProvider1 As System.Windows.Forms.HelpProvider
+    Friend WithEvents ImageList1 As System.Windows.Forms.ImageList
+    Friend WithEvents GroupBox2 As System.Windows.Forms.GroupBox
+    Friend WithEvents radioSchedule As System.Windows.Forms.RadioButton
+    Friend WithEvents radioManual As System.Windows.Forms.RadioButton
+    Friend WithEvents Label9 As System.Windows.Forms.Label
+    Friend WithEvents lblSchedule As System.Windows.Forms.Label
+    Friend WithEvents radioOffline As System.Windows.Forms.RadioButton
+    Friend WithEvents ToolTip1 As System.Windows.Forms.ToolTip
+    Friend WithEvents grpManual As System.Windows.Forms.GroupBox
+    Friend WithEvents RadioManual1 As System.Windows.Forms.RadioButton
+    Friend WithEvents txtLastTranBkDt As System.Windows.Forms.TextBox
+    Friend WithEvents txtLastFullBkDt As System.Windows.Forms.TextBox
+    Friend WithEvents Label3 As System.Windows.Forms.Label
+    Friend WithEvents Label8 As System.Windows.Forms.Label
+    Friend WithEvents Label10 As System.Windows.Forms.Label
+    Friend WithEvents Button1 As System.Windows.Forms.Button
+    Friend WithEvents CheckBoxCheckSum As System.Windows.Forms.CheckBox
+    Friend WithEvents Label6 As System.Windows.Forms.Label
+    Friend WithEvents CheckBoxVerify As System.Windows.Forms.CheckBox
+    Friend WithEvents ButtonMirrorBrowse As System.Windows.Forms.Button
+    Friend WithEvents ButtonMirrorBrowse1 As System.Windows.Forms.Button
+    Friend WithEvents TextBoxMirrorFolder As System.Windows.Forms.TextBox
+    Friend WithEvents TextBoxMirrorFolder1 As System.Windows.Forms.TextBox
+    Friend WithEvents ButtonBrowse As System.Windows.Forms.Button
+    Friend WithEvents TextBoxFolder As System.Windows.Forms.TextBox
+    Friend WithEvents GroupBox3 As System.Windows.Forms.GroupBox
+    Friend WithEvents ButtonEmailSetup As System.Windows.Forms.Button
+    Friend WithEvents CheckBoxEmail As System.Windows.Forms.CheckBox
+    Friend WithEvents GroupBox4 As System.Windows.Forms.GroupBox
+    Friend WithEvents buttonMBackup As System.Windows.Forms.Button
+    Friend WithEvents buttonOffline As System.Windows.Forms.Button
+    Friend WithEvents buttonOnline As System.Windows.Forms.Button
+    Friend WithEvents buttonDbStatus As System.Windows.Forms.Button
+    Friend WithEvents ButtonSave As System.Windows.Forms.Button
+    Friend WithEvents ButtonClose As System.Windows.Forms.Button
+    Friend WithEvents ButtonSchedule As System.Windows.Forms.Button
+    Friend WithEvents Label4 As System.Windows.Forms.Label
+    Friend WithEvents ButtonDelete As System.Windows.Forms.Button
+    Friend WithEvents NumericUpDownDay As System.Windows.Forms.NumericUpDown
+    Friend WithEvents RadioButtonBackupDays As System.Windows.Forms.RadioButton
+    Friend WithEvents buttonRestore As System.Windows.Forms.Button
+    Friend WithEvents RadioButtonBackupFiles As System.Windows.Forms.RadioButton
+    Friend WithEvents chkZipCompress As System.Windows.Forms.CheckBox
+End Class
