@@ -7,14 +7,6 @@ Imports System.Threading
 Partial Public Class FormMain
     Inherits System.Windows.Forms.Form
 
-    Public Shared _config As Configuration
-    Private Shared _progressForm As FormProgress
-    Dim _sourceLoginSecure As Boolean
-    Dim _sourceLogin, _sourcePassword As String
-    Dim connectedDB As String
-
-    Friend WithEvents ButtonShrink As System.Windows.Forms.Button
-
     ''' <summary>
     ''' Performs the Manual Backup of the database
     ''' </summary>
@@ -356,7 +348,7 @@ Partial Public Class FormMain
             End If
             ButtonShrink.Enabled = True
 
-            If Not My.Computer.FileSystem.GetFileInfo(mirrorFileName).IsReadOnly Then
+            If Not File.Exists(mirrorFileName) OrElse Not My.Computer.FileSystem.GetFileInfo(mirrorFileName).IsReadOnly Then
                 My.Computer.FileSystem.WriteAllText(mirrorFileName, logText, True)
             End If
             If Not String.IsNullOrEmpty(connectedDB) Then
@@ -370,7 +362,7 @@ Partial Public Class FormMain
 
         Catch excep As Exception
             logText += "Unknown error " & excep.Message & " while backup." & vbCrLf
-            If Not My.Computer.FileSystem.GetFileInfo(fileName).IsReadOnly Then
+            If Not File.Exists(fileName) OrElse Not My.Computer.FileSystem.GetFileInfo(fileName).IsReadOnly Then
                 My.Computer.FileSystem.WriteAllText(fileName, logText, False)
             End If
             Me.Cursor = Cursors.Default
@@ -410,7 +402,7 @@ Partial Public Class FormMain
             Next
 
             If File.Exists(backupFilePath(0)) Then
-                My.Computer.FileSystem.CopyFile(backupFilePath(0), backupFilePath(1) & "\Latest\" & backupFilePath(2), _
+                Microsoft.VisualBasic.FileIO.FileSystem.CopyFile(backupFilePath(0), backupFilePath(1) & "\Latest\" & backupFilePath(2), _
                                         Microsoft.VisualBasic.FileIO.UIOption.AllDialogs, Microsoft.VisualBasic.FileIO.UICancelOption.ThrowException)
             End If
 

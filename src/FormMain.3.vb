@@ -30,8 +30,8 @@ Partial Public Class FormMain
                 frmConnection.TextBoxPassword.Text = _sourcePassword
                 frmConnection.Text = "Source SQL Server Authentication"
                 ' In scheduled mode the dialog is pre-filled from the saved Full config, replacing
-                ' the session values set just above. Windows file names ignore case, so "full.dat"
-                ' is the same file the combo box loads as "Full.dat".
+                ' the session values set just above. The settings files are named in lower case,
+                ' so "full.dat" is the file the combo box loads for "Full".
                 If Not _isManual Then
                     Dim dataFullConfigPath As String = Application.LocalUserAppDataPath & "\"
                     dataFullConfigPath = dataFullConfigPath & "full.dat"
@@ -212,7 +212,7 @@ Partial Public Class FormMain
         Me.CheckedListBoxDataBases.Focus()
         Application.DoEvents()
         Dim manXmlHelper As New XmlHelper("EVVAZO")
-        Me._backupConfig = manXmlHelper.Load(Application.LocalUserAppDataPath & "\" & Me.ComboBoxBackupTypes.Text & ".dat")
+        Me._backupConfig = manXmlHelper.Load(Application.LocalUserAppDataPath & "\" & Me.ComboBoxBackupTypes.Text.ToLower & ".dat")
 
         If _backupConfig.BackupDeleteType = BackupConfig.deleteTypes.Days Then
             Me.RadioButtonBackupDays.Checked = True
@@ -440,8 +440,8 @@ Partial Public Class FormMain
         'Save the xml file in the local user settings for each user
         Try
             Dim xmlutil As New XmlHelper("EVVAZO")
-            xmlutil.Save(res, Application.LocalUserAppDataPath & "\" & Me.ComboBoxBackupTypes.Text & ".dat")
-            ' Saving Full also overwrites Transaction.dat with the same settings. "Full" in each
+            xmlutil.Save(res, Application.LocalUserAppDataPath & "\" & Me.ComboBoxBackupTypes.Text.ToLower & ".dat")
+            ' Saving Full also overwrites transaction.dat with the same settings. "Full" in each
             ' of the three paths becomes "Tran", so "D:\Backup\Full" gives "D:\Backup\Tran". The
             ' replace is case-sensitive, so "full" is left as it is. BackupType stays Full in that
             ' file, but loading a type always resets BackupType from the combo box text.
@@ -449,7 +449,7 @@ Partial Public Class FormMain
                 res.Folder = res.Folder.Replace("Full", "Tran")
                 res.MirrorFolder = res.MirrorFolder.Replace("Full", "Tran")
                 res.MirrorFolder1 = res.MirrorFolder1.Replace("Full", "Tran")
-                xmlutil.Save(res, Application.LocalUserAppDataPath & "\Transaction.dat")
+                xmlutil.Save(res, Application.LocalUserAppDataPath & "\transaction.dat")
             End If
 
             Application.DoEvents()

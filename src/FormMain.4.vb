@@ -16,12 +16,6 @@ Partial Public Class FormMain
     Private _conString As String
 #End Region
 
-    Friend WithEvents ButtonBackup As System.Windows.Forms.Button
-    Friend WithEvents ButtonTran As System.Windows.Forms.Button
-    Friend WithEvents BtnMrFolder2 As System.Windows.Forms.Button
-    Friend WithEvents BtnMrFolder1 As System.Windows.Forms.Button
-    Friend WithEvents BtnOpenFolder As System.Windows.Forms.Button
-
     Public Sub New()
         InitializeComponent()
     End Sub

@@ -141,7 +141,7 @@ Partial Public Class FormMain
                     If Not String.IsNullOrEmpty(currentDBLocation.ToString()) AndAlso folder IsNot Nothing Then
                         ' AllDialogs shows the shell progress dialog. Cancelling it throws, which
                         ' lands in the Catch that brings the database back online.
-                        My.Computer.FileSystem.CopyFile(sorceFilePath, targetFilePath, Microsoft.VisualBasic.FileIO.UIOption.AllDialogs, Microsoft.VisualBasic.FileIO.UICancelOption.ThrowException)
+                        Microsoft.VisualBasic.FileIO.FileSystem.CopyFile(sorceFilePath, targetFilePath, Microsoft.VisualBasic.FileIO.UIOption.AllDialogs, Microsoft.VisualBasic.FileIO.UICancelOption.ThrowException)
                     End If
 
                     ' The trailing comma makes the split at the mirror step end with an empty
@@ -424,6 +424,9 @@ Partial Public Class FormMain
         Try
             accessControl = Directory.GetAccessControl(folderPath)
             isWritable = True
+        Catch ex As PlatformNotSupportedException
+            ' Mono cannot read access control lists; the folder is taken as readable.
+            isWritable = True
         Catch ex As Exception
             isWritable = False
         End Try
@@ -568,7 +571,7 @@ Partial Public Class FormMain
         ' The argument is one "source;target" string because ParameterizedThreadStart takes a
         ' single Object. A path containing ';' would be split wrongly.
         Dim strFolderPaths() As String = copyFiles.ToString().Split(";")
-        My.Computer.FileSystem.CopyFile(strFolderPaths(0), strFolderPaths(1), Microsoft.VisualBasic.FileIO.UIOption.AllDialogs, Microsoft.VisualBasic.FileIO.UICancelOption.ThrowException)
+        Microsoft.VisualBasic.FileIO.FileSystem.CopyFile(strFolderPaths(0), strFolderPaths(1), Microsoft.VisualBasic.FileIO.UIOption.AllDialogs, Microsoft.VisualBasic.FileIO.UICancelOption.ThrowException)
     End Sub
 
 #Region "Backup Application"

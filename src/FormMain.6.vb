@@ -221,8 +221,8 @@ Partial Public Class FormMain
             bkTypeSetting = Utilities.loadScheduleBackupSettings("Server=" & bkTypeSetting.SourceServer & "; UID=" & bkTypeSetting.SourceLogin & "; PWD=" & bkTypeSetting.SourcePassword & " ; database=" & bkTypeSetting.ConnectDB & ";", bkTypeSetting)
         End If
         '----End loading database list
-        If bkTypeSetting.BackupType = BackupConfig.BkType.Database Then
-            If bkTypeSetting.BackupDeleteType = BackupConfig.DeleteType.DeleteAfter Then
+        If bkTypeSetting.BackupType = BackupConfig.BackupTypes.Full Then
+            If bkTypeSetting.BackupDeleteType = BackupConfig.deleteTypes.Days Then
                 Dim deletedFileNumber As Integer = 0
                 Dim deletedMirrorFileNumber As Integer = 0
 
@@ -385,7 +385,7 @@ Partial Public Class FormMain
                 End If
             End If
         Else 'delete transaction backup
-            If bkTypeSetting.BackupDeleteType = BackupConfig.DeleteType.DeleteAfter Then
+            If bkTypeSetting.BackupDeleteType = BackupConfig.deleteTypes.Days Then
                 Dim deletedFileNumber As Integer = 0
                 Dim deletedMirrorFileNumber As Integer = 0
 

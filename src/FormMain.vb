@@ -7,9 +7,6 @@ Imports Microsoft.SqlServer.Management.Smo
 Partial Public Class FormMain
     Inherits System.Windows.Forms.Form
 
-    Private Shared _xmlHelp As XmlHelper
-    Private Shared _testing As Boolean
-
     ''' <summary>
     ''' Runs one scheduled backup of every configured database. Per-database failures are logged and
     ''' the loop moves on. Order: back up, verify, msdb/master, compress, mirror, then the status
@@ -37,7 +34,7 @@ Partial Public Class FormMain
                     logfile = logfile & "full.dat"
                     backupStatus = "Full"
                 Case BackupConfig.BackupTypes.Transaction
-                    If File.Exists(logfile) Then
+                    If File.Exists(logfile & "transaction.dat") Then
                         logfile = logfile & "transaction.dat"
                     Else
                         logfile = logfile & "full.dat"
@@ -272,10 +269,10 @@ Partial Public Class FormMain
                                 If IO.File.Exists(CheckPath(backupCnf.Folder) & "\" & sevenZbdiDbFilecopyToMirror) Then
                                     ' ThrowException makes a user cancel in the copy dialog raise
                                     ' OperationCanceledException, handled in the Catch below.
-                                    My.Computer.FileSystem.CopyFile(CheckPath(backupCnf.Folder) & "\" & sevenZbdiDbFilecopyToMirror, CheckPath(backupCnf.MirrorFolder1) & "\" & sevenZbdiDbFilecopyToMirror, FileIO.UIOption.OnlyErrorDialogs, FileIO.UICancelOption.ThrowException)
+                                    FileIO.FileSystem.CopyFile(CheckPath(backupCnf.Folder) & "\" & sevenZbdiDbFilecopyToMirror, CheckPath(backupCnf.MirrorFolder1) & "\" & sevenZbdiDbFilecopyToMirror, FileIO.UIOption.OnlyErrorDialogs, FileIO.UICancelOption.ThrowException)
                                     backupLogText = backupLogText & "Mirroring second backup file for " & backupStatus & " backup of Database " & bdiDbFilecopyToMirror & " copied to " & backupCnf.MirrorFolder1 & " completed @ " & Date.Now.ToString & vbNewLine
                                 Else
-                                    My.Computer.FileSystem.CopyFile(CheckPath(backupCnf.Folder) & "\" & bdiDbFilecopyToMirror, CheckPath(backupCnf.MirrorFolder1) & "\" & bdiDbFilecopyToMirror, FileIO.UIOption.OnlyErrorDialogs, FileIO.UICancelOption.ThrowException)
+                                    FileIO.FileSystem.CopyFile(CheckPath(backupCnf.Folder) & "\" & bdiDbFilecopyToMirror, CheckPath(backupCnf.MirrorFolder1) & "\" & bdiDbFilecopyToMirror, FileIO.UIOption.OnlyErrorDialogs, FileIO.UICancelOption.ThrowException)
                                     backupLogText = backupLogText & "Mirroring second backup file for " & backupStatus & " backup of Database " & bdiDbFilecopyToMirror & " copied to " & backupCnf.MirrorFolder1 & " completed @ " & Date.Now.ToString & vbNewLine
                                 End If
                             Else
@@ -403,7 +400,7 @@ Partial Public Class FormMain
             End If
 
             ' The history log is appended to on every run, success or failure.
-            If Not My.Computer.FileSystem.GetFileInfo(historyLogFilePath).IsReadOnly Then My.Computer.FileSystem.WriteAllText(historyLogFilePath, backupLogText, True)
+            If Not File.Exists(historyLogFilePath) OrElse Not My.Computer.FileSystem.GetFileInfo(historyLogFilePath).IsReadOnly Then My.Computer.FileSystem.WriteAllText(historyLogFilePath, backupLogText, True)
             Application.DoEvents()
         End Try
     End Sub

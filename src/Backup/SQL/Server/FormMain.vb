@@ -1,9 +1,7 @@
 Imports System.Web.Mail
 Imports Microsoft.SqlServer.Management.Common
 Imports Microsoft.SqlServer.Management.Smo
-Imports Backup.SQL.Server.Helpers
 
-Namespace Backup.SQL.Server
 <Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
 Partial Public Class FormMain
     Inherits System.Windows.Forms.Form
@@ -14,8 +12,6 @@ Partial Public Class FormMain
     ''' through FormMain._config.
     ''' </summary>
     Public Shared _config As Configuration
-    Private _loading as Boolean
-    Private _isManual As Boolean
 
     Private Shared _testing As Boolean = False
     Private Shared _xmlHelp As XmlHelper
@@ -25,7 +21,6 @@ Partial Public Class FormMain
     Private _sourceLoginSecure As Boolean
     Private _sourceLogin, _sourcePassword As String
     Private _backupFolder, _mirrorFolder, _mirrorFolder1 As String
-    Private _conString As String
     Private _serverName As String
     Private dbs As String
     Private connectedDB As String 'to hold what server is selected in the drop down list
@@ -110,6 +105,9 @@ Partial Public Class FormMain
             ' The helper is created before any branch runs because every command-line branch that
             ' loads settings goes through it.
             _xmlHelp = New XmlHelper("EVVAZO")
+            ' The mail settings are loaded before any window is used. A read failure is shown only
+            ' where a window opens, not on the unattended -FULL and -TRAN runs.
+            _config = _xmlHelp.LoadEncrypted(Application.LocalUserAppDataPath & "\data.dat", cmdArgs.Length = 0 OrElse UCase(cmdArgs(0)).StartsWith("-MANUAL"))
 
             ' Any argument at all selects command-line mode, and only the first argument chooses
             ' the action.
@@ -208,4 +206,3 @@ Partial Public Class FormMain
     End Sub
 
 End Class
-End Namespace

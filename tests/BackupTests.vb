@@ -1,0 +1,68 @@
+''' <summary>The backup jobs: manual online and offline, and the scheduled -FULL and -TRAN runs.</summary>
+Public Class BackupTests
+    Private Shared Function OnlyFile(ByVal folder As String, ByVal pattern As String) As String
+        Return Assert.Single(Directory.GetFiles(folder, pattern))
+    End Function
+
+    ''' <summary>What 7za lists in an archive.</summary>
+    Private Shared Function ListArchive(ByVal archive As String) As String
+        Dim info As New ProcessStartInfo("7za", "l -pARCHIVE_PASSWORD """ & archive & """") With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Using p As Process = Process.Start(info)
+            Dim output As String = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Return output
+        End Using
+    End Function
+
+    Private Shared Function Status(ByVal database As String) As String
+        Return CStr(Env.Sql("master", "SELECT DATABASEPROPERTYEX('" & database & "', 'Status')"))
+    End Function
+
+    <Fact>
+    Public Sub ManualOnlineBackupCompressesAndCopiesToLatestAndMirror()
+        Dim env As New Env
+        Dim database As String = Env.NewDatabase(True)
+        Dim folder As String = env.Folder("Backup/Manual")
+        Dim mirror As String = env.Folder("Mirror/Manual")
+        Dim driver As New Driver
+        driver.OnForm(Of FormMain)(Sub(main)
+                                       main.TextBoxFolder.Text = folder
+                                       main.TextBoxMirrorFolder.Text = mirror
+                                       main.chkZipCompress.Checked = True
+                                       main.buttonMBackup.PerformClick()
+                                   End Sub)
+        Env.Start(driver, Env.Manual("-MANUAL", database))
+
+        Dim bak As String = Path.GetFileName(OnlyFile(folder, database & "-*-CP-Full.bak"))
+        Dim archive As String = bak.Replace(".bak", ".7z")
+        Assert.Contains(bak, ListArchive(Path.Combine(folder, archive)))
+        Assert.True(driver.WaitFor(Function() File.Exists(Path.Combine(mirror, archive)) AndAlso File.Exists(Path.Combine(folder, "Latest", archive)) AndAlso File.Exists(Path.Combine(mirror, "Latest", archive))), driver.Shown())
+        Assert.Contains("Manual backup successfully done", driver.Shown())
+        Assert.Contains("Manual backup Database [" & database & "]", File.ReadAllText(Path.Combine(Application.StartupPath, "BackupLog", "HISTORY_LOG_Manual.log")))
+        Assert.Equal(folder, Env.Sql(database, "SELECT AnyValue FROM ConfigSub WHERE ConfigMastId = '#CM761' AND ConfigCode = '1'"))
+    End Sub
+
+    <Fact>
+    Public Sub OfflineBackupCopiesTheDataFileAndBringsTheDatabaseBack()
+        Dim env As New Env
+        Dim database As String = Env.NewDatabase(True)
+        Dim folder As String = env.Folder("Backup/MDF_Backup")
+        Dim mirror As String = env.Folder("Mirror/MDF_Backup")
+        Dim driver As New Driver
+        driver.OnForm(Of FormMain)(Sub(main)
+                                       Assert.True(main.radioOffline.Checked)
+                                       main.TextBoxFolder.Text = folder
+                                       main.TextBoxMirrorFolder.Text = mirror
+                                       main.TextBoxMirrorFolder1.Text = ""
+                                       main.chkZipCompress.Checked = False
+                                       main.buttonOffline.PerformClick()
+                                   End Sub)
+        Env.Start(driver, Env.Manual("-MANUALOFF", database))
+
+        Dim copy As String = OnlyFile(folder, database & "-*-Offline-Full.mdf")
+        Assert.True(driver.WaitFor(Function() File.Exists(Path.Combine(mirror, Path.GetFileName(copy)))), driver.Shown())
+        Assert.Contains("Offline Copy MDF database done successfully", driver.Shown())
+        Assert.Equal("ONLINE", Status(database))
+        Assert.Equal(2, Env.Sql(database, "SELECT COUNT(*) FROM Items"))
+    End Sub
+End Class
