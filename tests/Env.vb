@@ -65,8 +65,56 @@ Public Class Env
         driver.Run(Sub() FormMain.Main(args))
     End Sub
 
+    ''' <summary>A mail server for the test on a free port below 10000 (Email Setup's limit).</summary>
+    Public Shared Function StartSmtp() As netDumbster.smtp.SimpleSmtpServer
+        Static nextPort As Integer = 9000
+        nextPort += 1
+        Return netDumbster.smtp.SimpleSmtpServer.Start(nextPort)
+    End Function
+
     ''' <summary>The -MANUAL arguments for the given databases, connected as sa.</summary>
     Public Shared Function Manual(ByVal switch As String, ByVal ParamArray databases As String()) As String()
         Return New String() {switch, "server:" & Server, "db:" & String.Join(",", databases), "uid:sa", "pwd:" & Password}
     End Function
 End Class
+
+''' <summary>Steps on the main window that several tests take.</summary>
+Public Module Steps
+    ''' <summary>Connects through the login dialog that the Connect button (or schedule mode) opens.</summary>
+    Public Sub AnswerLogin(ByVal driver As Driver, Optional ByVal password As String = Nothing)
+        driver.OnForm(Of LoginForm)(Sub(login)
+                                        login.TextBoxServer.Text = Env.Server
+                                        login.CheckBox1.Checked = False
+                                        login.TextBoxUserName.Text = "sa"
+                                        login.TextBoxPassword.Text = If(password, Env.Password)
+                                        login.OK.PerformClick()
+                                    End Sub)
+    End Sub
+
+    Public Sub Check(ByVal main As FormMain, ByVal database As String)
+        For i As Integer = 0 To main.CheckedListBoxDataBases.Items.Count - 1
+            If main.CheckedListBoxDataBases.Items(i).ToString = "[" & database & "]" Then main.CheckedListBoxDataBases.SetItemChecked(i, True)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Saves the full schedule settings in the window's schedule mode (which also writes the
+    ''' transaction settings, with Tran for Full in the folders).
+    ''' </summary>
+    Public Sub SaveScheduleInWindow(ByVal database As String, ByVal folder As String, ByVal mirror As String)
+        Dim driver As New Driver
+        AnswerLogin(driver)
+        driver.Answer = Function(text) If(text.StartsWith("It is recommended"), DialogResult.No, DialogResult.Yes)
+        driver.OnForm(Of FormMain)(Sub(main)
+                                       main.radioSchedule.Checked = True
+                                       Assert.Equal("Disconnect", main.ButtonSourceConnect.Text)
+                                       main.TextBoxFolder.Text = folder
+                                       main.TextBoxMirrorFolder.Text = mirror
+                                       Check(main, database)
+                                       main.ButtonSave.PerformClick()
+                                       Assert.False(main.ButtonSave.Enabled)
+                                       main.Close()
+                                   End Sub)
+        Env.Start(driver)
+    End Sub
+End Module
