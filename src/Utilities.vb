@@ -32,7 +32,8 @@ Module Utilities
         End If
         Dim loginInfo As New NetworkCredential(config.EmailLogin, config.EmailPassword)
         smtp.Host = config.SmtpHost
-        smtp.UseDefaultCredentials = config.UseDefaultCredentials
+        ' The login below is set as the credentials, which take the place of default credentials
+        ' (Mono's SmtpClient refuses UseDefaultCredentials = True).
         smtp.Credentials = loginInfo
         smtp.EnableSsl = config.EnableSSL
         Try
@@ -107,7 +108,7 @@ Module Utilities
         eventMsg.SubjectEncoding = System.Text.Encoding.UTF8
 
         Dim loginInfo As New NetworkCredential(sUID, sPWD)
-        smtp.UseDefaultCredentials = True
+        ' As in SendEmail, the login is the credentials.
         smtp.Credentials = loginInfo
         Try
             smtp.Send(eventMsg)

@@ -66,3 +66,37 @@ Public Class BackupTests
         Assert.Equal(2, Env.Sql(database, "SELECT COUNT(*) FROM Items"))
     End Sub
 End Class
+
+''' <summary>The other buttons of the manual modes: Bring Online, Check Status and Shrink DB.</summary>
+Public Class DatabaseButtonTests
+    <Fact>
+    Public Sub BringOnlineAndCheckStatusInOfflineMode()
+        Dim env As New Env
+        Dim database As String = Env.NewDatabase(True)
+        Dim driver As New Driver
+        driver.OnForm(Of FormMain)(Sub(main)
+                                       Assert.True(main.buttonOnline.Visible)
+                                       Env.Sql("master", "ALTER DATABASE [" & database & "] SET OFFLINE WITH ROLLBACK IMMEDIATE")
+                                       main.buttonDbStatus.PerformClick()
+                                       main.buttonOnline.PerformClick()
+                                       main.buttonDbStatus.PerformClick()
+                                       main.Close()
+                                   End Sub)
+        Env.Start(driver, Env.Manual("-MANUALOFF", database))
+        Assert.Equal({"Database " & database & " is OFFLINE", "Selected database(s) brought ONLINE successfully", "Database " & database & " is ONLINE"}, driver.Messages.Take(3).Select(Function(m) m.Trim).ToArray)
+        Assert.Equal("ONLINE", Env.Sql("master", "SELECT DATABASEPROPERTYEX('" & database & "', 'Status')"))
+    End Sub
+
+    <Fact>
+    Public Sub ShrinkDbShrinksTheCheckedDatabases()
+        Dim env As New Env
+        Dim database As String = Env.NewDatabase(True)
+        Dim driver As New Driver
+        driver.OnForm(Of FormMain)(Sub(main)
+                                       main.ButtonShrink.PerformClick()
+                                       main.Close()
+                                   End Sub)
+        Env.Start(driver, Env.Manual("-MANUAL", database))
+        Assert.Equal("Database(s) shrunk successfully", driver.Shown().Trim)
+    End Sub
+End Class

@@ -1,5 +1,8 @@
 Imports System.Reflection
 
+' The program's windows, settings folder and shared fields belong to one process: one test at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Drives the program's windows from a timer on the test's thread: each window that opens is
 ''' handed once to the test's handler for its type, and each message box is answered and its text
@@ -82,7 +85,7 @@ Public Class Driver
     Private Shared Sub Press(ByVal box As Form, ByVal result As DialogResult)
         Dim buttons = CType(box.GetType.GetField("buttons", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box), Button())
         Dim pressed = buttons.Where(Function(b) b IsNot Nothing)
-        Dim match = pressed.FirstOrDefault(Function(b) b.DialogResult = result)
+        Dim match = pressed.FirstOrDefault(Function(b) b.DialogResult = result OrElse b.Text.Replace("&", "") = result.ToString)
         If match Is Nothing AndAlso result = DialogResult.Yes Then match = pressed.FirstOrDefault(Function(b) b.DialogResult = DialogResult.OK)
         If match Is Nothing Then match = pressed.First()
         match.PerformClick()

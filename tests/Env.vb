@@ -16,6 +16,10 @@ Public Class Env
         Root = Path.Combine(Path.GetTempPath(), "backup-test-" & Guid.NewGuid().ToString("N").Substring(0, 10))
         Directory.CreateDirectory(Root)
         Environment.SetEnvironmentVariable("XDG_DATA_HOME", Path.Combine(Root, "data"))
+        ' Each run of the program is a process of its own: the switches it keeps in shared fields start anew.
+        For Each name As String In {"_isManualOff", "_testing"}
+            GetType(FormMain).GetField(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, False)
+        Next
         File.Copy(Path.Combine(StubBin, "Restore.SQL.Server.exe"), Path.Combine(Application.StartupPath, "Restore.SQL.Server.exe"), True)
         File.Copy(Path.Combine(StubBin, "SmartSchedule.exe"), Path.Combine(Application.StartupPath, "..", "SmartSchedule.exe"), True)
     End Sub
@@ -112,7 +116,7 @@ Public Module Steps
                                        main.TextBoxMirrorFolder.Text = mirror
                                        Check(main, database)
                                        main.ButtonSave.PerformClick()
-                                       Assert.False(main.ButtonSave.Enabled)
+                                       Assert.False(main.ButtonSave.Enabled, driver.Shown())
                                        main.Close()
                                    End Sub)
         Env.Start(driver)

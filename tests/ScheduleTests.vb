@@ -1,0 +1,81 @@
+''' <summary>The scheduled backups: -FULL and -TRAN from the window's settings, and TRAN BK.</summary>
+Public Class ScheduleTests
+    Private Shared Function OnlyFile(ByVal folder As String, ByVal pattern As String) As String
+        Return Assert.Single(Directory.GetFiles(folder, pattern))
+    End Function
+
+    ''' <summary>The ConfigSub password form that getDecodePwd reads back.</summary>
+    Private Shared Function Encoded(ByVal password As String) As String
+        Return String.Join("~", password.Reverse().Select(Function(c) (AscW(c) - 5).ToString))
+    End Function
+
+    <Fact>
+    Public Sub ScheduledFullBackupRunsFromTheWindowsSettingsAndMailsItsReport()
+        Dim env As New Env
+        Dim database As String = Env.NewDatabase(True)
+        Dim folder As String = env.Folder("Backup/Schedule/Full")
+        Dim mirror As String = env.Folder("Mirror/Schedule/Full")
+        SaveScheduleInWindow(database, folder, mirror)
+        Dim smtp = Env.StartSmtp()
+        Env.Sql(database, "UPDATE ConfigMast SET NumValue = 1 WHERE ConfigMastID = '#CM661'" & vbLf & "GO" & vbLf & "UPDATE ConfigSub SET AnyValue = '" & smtp.Configuration.Port & "' WHERE ConfigMastId = '#CM661' AND ConfigCode = 'PORT'")
+        Dim history As String = Path.Combine(Application.StartupPath, "BackupLog", "HISTORY_FULL_LOG_Schedule.log")
+        IO.File.Delete(history)
+
+        Dim driver As New Driver
+        Env.Start(driver, "-FULL")
+        ' The copy of the application runs a .bat file, which fails here and says so from its thread.
+        driver.WaitFor(Function() driver.Shown().Contains("Exception"), 10)
+        smtp.Stop()
+
+        Dim bak As String = Path.GetFileName(OnlyFile(folder, database & "-*-FULL-Sch.bak"))
+        Assert.True(IO.File.Exists(Path.Combine(mirror, bak)))
+        OnlyFile(folder, "msdb-*.bak")
+        OnlyFile(folder, "master-*.bak")
+        Dim log As String = IO.File.ReadAllText(history)
+        Assert.Contains("Full backup Database [" & database & "]", log)
+        Assert.Contains("Full Backup completed successfully", log)
+        Assert.Equal(1, smtp.ReceivedEmailCount)
+    End Sub
+
+    <Fact>
+    Public Sub ScheduledLogBackupRestoresOnTheSecondaryServer()
+        Dim env As New Env
+        Dim database As String = Env.NewDatabase(True)
+        Dim folder As String = env.Folder("Backup/Schedule/Full")
+        Dim mirror As String = env.Folder("Mirror/Schedule/Full")
+        Dim tranFolder As String = env.Folder("Backup/Schedule/Tran")
+        SaveScheduleInWindow(database, folder, mirror)
+        Env.Sql("master", "BACKUP DATABASE [" & database & "] TO DISK = N'" & env.Folder("first") & "/full.bak'")
+        Env.Sql(database, "UPDATE ConfigMast SET NumValue = 1 WHERE ConfigMastID = '#CM673'" & vbLf & "GO" & vbLf &
+                "UPDATE ConfigSub SET AnyValue = '" & Env.Server & "' WHERE ConfigMastId = '#CM673' AND ConfigCode = 'SN'" & vbLf & "GO" & vbLf &
+                "UPDATE ConfigSub SET AnyValue = '" & Encoded(Env.Password) & "' WHERE ConfigMastId = '#CM673' AND ConfigCode = 'PD'")
+
+        Dim driver As New Driver
+        Env.Start(driver, "-TRAN")
+
+        Dim bak As String = Path.GetFileName(OnlyFile(tranFolder, database & "-*-TRAN-Sch.bak"))
+        Assert.True(IO.File.Exists(Path.Combine(mirror.Replace("Full", "Tran"), bak)))
+        Assert.Contains("Restore to Secondary Server successfully done", driver.Shown())
+        Assert.Equal("RESTORING", Env.Sql("master", "SELECT DATABASEPROPERTYEX('Bak_" & database & "', 'Status')"))
+        Assert.Equal("L", Env.Sql("msdb", "SELECT TOP 1 restore_type FROM restorehistory WHERE destination_database_name = 'Bak_" & database & "'"))
+    End Sub
+
+    <Fact>
+    Public Sub TranBkButtonTakesTheLogBackups()
+        Dim env As New Env
+        Dim database As String = Env.NewDatabase(True)
+        Dim folder As String = env.Folder("Backup/Schedule/Tran")
+        Dim config As New BackupConfig With {.Folder = folder, .MirrorFolder = "", .MirrorFolder1 = "", .SourceServer = Env.Server, .SourceLoginSecure = False, .SourceLogin = "sa", .SourcePassword = Env.Password, .BackupType = BackupConfig.BackupTypes.Transaction, .BackupDeleteType = BackupConfig.deleteTypes.Files, .DeleteAfter = 200}
+        config.Databases.Add("[" & database & "]")
+        Call New XmlHelper("EVVAZO").Save(config, Path.Combine(env.Settings, "transaction.dat"))
+        Env.Sql("master", "BACKUP DATABASE [" & database & "] TO DISK = N'" & env.Folder("first") & "/full.bak'")
+        Dim driver As New Driver
+        driver.OnForm(Of FormMain)(Sub(main)
+                                       Assert.True(main.ButtonTran.Visible)
+                                       main.ButtonTran.PerformClick()
+                                       main.Close()
+                                   End Sub)
+        Env.Start(driver, Env.Manual("-MANUAL", database))
+        OnlyFile(folder, database & "-*-TRAN-Sch.bak")
+    End Sub
+End Class
