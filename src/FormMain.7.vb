@@ -121,14 +121,15 @@ Partial Public Class FormMain
     End Sub
 
     Private Sub BtnOpenFolder_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnOpenFolder.Click
-        Process.Start(TextBoxFolder.Text)
+        ' Explorer is named, as Mono does not open a folder given alone to Process.Start.
+        Process.Start("explorer.exe", """" & TextBoxFolder.Text & """")
     End Sub
 
     Private Sub BtnMrFolder1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnMrFolder1.Click
-        Process.Start(TextBoxMirrorFolder.Text)
+        Process.Start("explorer.exe", """" & TextBoxMirrorFolder.Text & """")
     End Sub
 
     Private Sub BtnMrFolder2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnMrFolder2.Click
-        Process.Start(TextBoxMirrorFolder1.Text)
+        Process.Start("explorer.exe", """" & TextBoxMirrorFolder1.Text & """")
     End Sub
 End Class
