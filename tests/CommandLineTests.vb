@@ -118,3 +118,35 @@ Public Class CommandLineTests
         Assert.Equal(folders.OrderBy(Function(f) f), IO.File.ReadAllLines(log).OrderBy(Function(f) f))
     End Sub
 End Class
+
+''' <summary>The folder buttons: the folder dialog and the Backup layout made under the chosen folder.</summary>
+Public Class FolderTests
+    <Fact>
+    Public Sub BrowseMakesTheBackupLayoutUnderTheChosenFolder()
+        Dim env As New Env
+        Dim database As String = Env.NewDatabase(True)
+        Dim chosen As String = env.Folder("Chosen")
+        Dim mirror As String = env.Folder("Mirror")
+        Dim folders As String() = Nothing
+        Dim driver As New Driver
+        driver.OnForm(Of FormMain)(Sub(main)
+                                       driver.ChosenFolder = chosen
+                                       main.ButtonBrowse.PerformClick()
+                                       driver.ChosenFolder = mirror
+                                       main.ButtonMirrorBrowse.PerformClick()
+                                       folders = {main.TextBoxFolder.Text, main.TextBoxMirrorFolder.Text}
+                                       main.Close()
+                                   End Sub)
+        Env.Start(driver, Env.Manual("-MANUAL", database))
+
+        Assert.Equal({chosen & "\Backup\Manual", mirror & "\Backup\Manual"}, folders)
+        For Each root As String In {chosen, mirror}
+            For Each layout As String In {"Backup/Manual", "Backup/Schedule/Full", "Backup/Schedule/Tran"}
+                Assert.True(Directory.Exists(Path.Combine(root, layout)), layout)
+            Next
+        Next
+        ' The data files of the stand-in are on the same drive as the chosen folder.
+        Assert.StartsWith("It is recommend that select other Device", driver.Shown())
+        Assert.DoesNotContain("Delete Permission denied", driver.Shown())
+    End Sub
+End Class

@@ -12,6 +12,8 @@ Public Class Driver
     Public ReadOnly Messages As New List(Of String)
     ''' <summary>The button pressed in a message box with the given text; Yes or OK by default.</summary>
     Public Answer As Func(Of String, DialogResult) = Function(text) DialogResult.Yes
+    ''' <summary>The folder chosen in a folder dialog.</summary>
+    Public ChosenFolder As String
     Private ReadOnly _handlers As New Dictionary(Of Type, Action(Of Form))
     Private ReadOnly _seen As New HashSet(Of Form)
     Private _failure As Exception
@@ -70,6 +72,12 @@ Public Class Driver
                 End SyncLock
                 Dim result As DialogResult = Answer(text)
                 form.BeginInvoke(Sub() Press(form, result))
+            ElseIf form.GetType.Name = "DialogForm" AndAlso TypeOf form.GetType.GetField("owner", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(form) Is FolderBrowserDialog Then
+                Dim dialog = CType(form.GetType.GetField("owner", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(form), FolderBrowserDialog)
+                form.BeginInvoke(Sub()
+                                     dialog.SelectedPath = ChosenFolder
+                                     CType(GetType(FolderBrowserDialog).GetField("okButton", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(dialog), Button).PerformClick()
+                                 End Sub)
             ElseIf _handlers.ContainsKey(form.GetType) Then
                 form.BeginInvoke(Sub()
                                      Try
