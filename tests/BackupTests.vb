@@ -1,9 +1,5 @@
 ''' <summary>The backup jobs: manual online and offline, and the scheduled -FULL and -TRAN runs.</summary>
 Public Class BackupTests
-    Private Shared Function OnlyFile(ByVal folder As String, ByVal pattern As String) As String
-        Return Assert.Single(Directory.GetFiles(folder, pattern))
-    End Function
-
     ''' <summary>What 7za lists in an archive.</summary>
     Private Shared Function ListArchive(ByVal archive As String) As String
         Dim info As New ProcessStartInfo("7za", "l -pARCHIVE_PASSWORD """ & archive & """") With {.UseShellExecute = False, .RedirectStandardOutput = True}
@@ -33,7 +29,7 @@ Public Class BackupTests
                                    End Sub)
         Env.Start(driver, Env.Manual("-MANUAL", database))
 
-        Dim bak As String = Path.GetFileName(OnlyFile(folder, database & "-*-CP-Full.bak"))
+        Dim bak As String = Path.GetFileName(Env.OnlyFile(folder, database & "-*-CP-Full.bak"))
         Dim archive As String = bak.Replace(".bak", ".7z")
         Assert.Contains(bak, ListArchive(Path.Combine(folder, archive)))
         Assert.True(driver.WaitFor(Function() File.Exists(Path.Combine(mirror, archive)) AndAlso File.Exists(Path.Combine(folder, "Latest", archive)) AndAlso File.Exists(Path.Combine(mirror, "Latest", archive))), driver.Shown())
@@ -59,7 +55,7 @@ Public Class BackupTests
                                    End Sub)
         Env.Start(driver, Env.Manual("-MANUALOFF", database))
 
-        Dim copy As String = OnlyFile(folder, database & "-*-Offline-Full.mdf")
+        Dim copy As String = Env.OnlyFile(folder, database & "-*-Offline-Full.mdf")
         Assert.True(driver.WaitFor(Function() File.Exists(Path.Combine(mirror, Path.GetFileName(copy)))), driver.Shown())
         Assert.Contains("Offline Copy MDF database done successfully", driver.Shown())
         Assert.Equal("ONLINE", Status(database))

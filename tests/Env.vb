@@ -69,6 +69,11 @@ Public Class Env
         driver.Run(Sub() FormMain.Main(args))
     End Sub
 
+    ''' <summary>The one file in the folder that the pattern names.</summary>
+    Public Shared Function OnlyFile(ByVal folder As String, ByVal pattern As String) As String
+        Return Assert.Single(Directory.GetFiles(folder, pattern))
+    End Function
+
     ''' <summary>A mail server for the test on a free port below 10000 (Email Setup's limit).</summary>
     Public Shared Function StartSmtp() As netDumbster.smtp.SimpleSmtpServer
         Static nextPort As Integer = 9000

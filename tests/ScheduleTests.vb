@@ -1,9 +1,5 @@
 ''' <summary>The scheduled backups: -FULL and -TRAN from the window's settings, and TRAN BK.</summary>
 Public Class ScheduleTests
-    Private Shared Function OnlyFile(ByVal folder As String, ByVal pattern As String) As String
-        Return Assert.Single(Directory.GetFiles(folder, pattern))
-    End Function
-
     ''' <summary>The ConfigSub password form that getDecodePwd reads back.</summary>
     Private Shared Function Encoded(ByVal password As String) As String
         Return String.Join("~", password.Reverse().Select(Function(c) (AscW(c) - 5).ToString))
@@ -27,10 +23,10 @@ Public Class ScheduleTests
         driver.WaitFor(Function() driver.Shown().Contains("Exception"), 10)
         smtp.Stop()
 
-        Dim bak As String = Path.GetFileName(OnlyFile(folder, database & "-*-FULL-Sch.bak"))
+        Dim bak As String = Path.GetFileName(Env.OnlyFile(folder, database & "-*-FULL-Sch.bak"))
         Assert.True(IO.File.Exists(Path.Combine(mirror, bak)))
-        OnlyFile(folder, "msdb-*.bak")
-        OnlyFile(folder, "master-*.bak")
+        Env.OnlyFile(folder, "msdb-*.bak")
+        Env.OnlyFile(folder, "master-*.bak")
         Dim log As String = IO.File.ReadAllText(history)
         Assert.Contains("Full backup Database [" & database & "]", log)
         Assert.Contains("Full Backup completed successfully", log)
@@ -53,7 +49,7 @@ Public Class ScheduleTests
         Dim driver As New Driver
         Env.Start(driver, "-TRAN")
 
-        Dim bak As String = Path.GetFileName(OnlyFile(tranFolder, database & "-*-TRAN-Sch.bak"))
+        Dim bak As String = Path.GetFileName(Env.OnlyFile(tranFolder, database & "-*-TRAN-Sch.bak"))
         Assert.True(IO.File.Exists(Path.Combine(mirror.Replace("Full", "Tran"), bak)))
         Assert.Contains("Restore to Secondary Server successfully done", driver.Shown())
         Assert.Equal("RESTORING", Env.Sql("master", "SELECT DATABASEPROPERTYEX('Bak_" & database & "', 'Status')"))
@@ -76,6 +72,6 @@ Public Class ScheduleTests
                                        main.Close()
                                    End Sub)
         Env.Start(driver, Env.Manual("-MANUAL", database))
-        OnlyFile(folder, database & "-*-TRAN-Sch.bak")
+        Env.OnlyFile(folder, database & "-*-TRAN-Sch.bak")
     End Sub
 End Class
