@@ -32,6 +32,7 @@ Public Class BackupTests
         Dim bak As String = Path.GetFileName(Env.OnlyFile(folder, database & "-*-CP-Full.bak"))
         Dim archive As String = bak.Replace(".bak", ".7z")
         Assert.Contains(bak, ListArchive(Path.Combine(folder, archive)))
+        Env.Sql("master", "RESTORE VERIFYONLY FROM DISK = N'" & Path.Combine(folder, bak) & "'")
         Assert.True(driver.WaitFor(Function() File.Exists(Path.Combine(mirror, archive)) AndAlso File.Exists(Path.Combine(folder, "Latest", archive)) AndAlso File.Exists(Path.Combine(mirror, "Latest", archive))), driver.Shown())
         Assert.Contains("Manual backup successfully done", driver.Shown())
         Assert.Contains("Manual backup Database [" & database & "]", File.ReadAllText(Path.Combine(Application.StartupPath, "BackupLog", "HISTORY_LOG_Manual.log")))
