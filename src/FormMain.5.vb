@@ -809,12 +809,13 @@ Partial Public Class FormMain
         If IO.Directory.Exists(backupFilePath) Then
             Try
                 Dim My_Files As ReadOnlyCollection(Of String)
-                ' "db*" also matches files of other databases whose names start with db. The .7z
-                ' pattern is searched only when no .bak file is found.
-                My_Files = My.Computer.FileSystem.GetFiles(backupFilePath, FileIO.SearchOption.SearchTopLevelOnly, db & "*CP-Full.bak")
+                ' The name is followed by the yyyy-MM-dd-HH-mm stamp, so files of other databases
+                ' whose names start with db do not match. The .7z pattern is searched only when no
+                ' .bak file is found.
+                My_Files = My.Computer.FileSystem.GetFiles(backupFilePath, FileIO.SearchOption.SearchTopLevelOnly, db & "-????-??-??-??-??-CP-Full.bak")
 
                 If My_Files.Count = 0 Then
-                    My_Files = My.Computer.FileSystem.GetFiles(backupFilePath, FileIO.SearchOption.SearchTopLevelOnly, db & "*CP-Full.7z")
+                    My_Files = My.Computer.FileSystem.GetFiles(backupFilePath, FileIO.SearchOption.SearchTopLevelOnly, db & "-????-??-??-??-??-CP-Full.7z")
                 End If
 
                 'sort the files

@@ -59,6 +59,8 @@ Public Class RulesTests
         Dim folder As String = env.Folder("Backup/Manual")
         For age As Integer = 1 To 4
             OldFile(folder, database & "-2026-11-0" & age & "-02-00-CP-Full.bak", age + 10)
+            ' A database whose name starts with this one's keeps its backups.
+            OldFile(folder, database & "x-2026-11-0" & age & "-02-00-CP-Full.bak", age + 10)
         Next
         Dim driver As New Driver
         driver.OnForm(Of FormMain)(Sub(main)
@@ -74,6 +76,7 @@ Public Class RulesTests
         Assert.Equal(3, kept.Length)
         Assert.DoesNotContain(database & "-2026-11-04-02-00-CP-Full.bak", kept)
         Assert.DoesNotContain(database & "-2026-11-03-02-00-CP-Full.bak", kept)
+        Assert.Equal(4, Directory.GetFiles(folder, database & "x-*").Length)
 
         Dim failing As New Driver
         failing.OnForm(Of FormMain)(Sub(main)
