@@ -395,8 +395,10 @@ Partial Public Class FormMain
         End If
 
         Try
+            ' The name is "<db>-yyyy-MM-dd-HH-mm-CP-<type>": the stamp in the pattern keeps out the
+            ' files of other databases whose names start with the same text.
             Dim tokens = backupFilePath(2).Split("-"c)
-            Dim fileList() As String = System.IO.Directory.GetFiles(backupFilePath(1) & "\Latest\", tokens(0) & "*.*")
+            Dim fileList() As String = System.IO.Directory.GetFiles(backupFilePath(1) & "\Latest\", String.Join("-", tokens, 0, tokens.Length - 7) & "-????-??-??-??-??-*.*")
             For Each fileName As String In fileList
                 File.Delete(fileName)
             Next

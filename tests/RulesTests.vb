@@ -59,9 +59,10 @@ Public Class RulesTests
         Dim folder As String = env.Folder("Backup/Manual")
         For age As Integer = 1 To 4
             OldFile(folder, database & "-2026-11-0" & age & "-02-00-CP-Full.bak", age + 10)
-            ' A database whose name starts with this one's keeps its backups.
+            ' A database whose name starts with this one's keeps its backups and its Latest copy.
             OldFile(folder, database & "x-2026-11-0" & age & "-02-00-CP-Full.bak", age + 10)
         Next
+        Dim latest As String = OldFile(env.Folder("Backup/Manual/Latest"), database & "x-2026-11-01-02-00-CP-Full.bak", 11)
         Dim driver As New Driver
         driver.OnForm(Of FormMain)(Sub(main)
                                        main.TextBoxFolder.Text = folder
@@ -77,6 +78,8 @@ Public Class RulesTests
         Assert.DoesNotContain(database & "-2026-11-04-02-00-CP-Full.bak", kept)
         Assert.DoesNotContain(database & "-2026-11-03-02-00-CP-Full.bak", kept)
         Assert.Equal(4, Directory.GetFiles(folder, database & "x-*").Length)
+        Assert.True(driver.WaitFor(Function() Directory.GetFiles(Path.GetDirectoryName(latest), database & "-*").Length = 1))
+        Assert.True(IO.File.Exists(latest))
 
         Dim failing As New Driver
         failing.OnForm(Of FormMain)(Sub(main)
