@@ -108,8 +108,9 @@ Partial Public Class FormMain
 
     Private Shared Sub updateBackupDate(ByVal conString As String, ByVal dbName As String, ByVal bkpType As String)
         ' The backup date is updated only when the last recorded one is more than three days
-        ' before today. DateTime.Parse throws if the returned text is not a date.
-        If (DateTime.Parse(Utilities.getLastBackupStatus(conString, dbName, bkpType)) < DateTime.Today.AddDays(-3)) Then
+        ' before today. A database with no recorded backup ("None !") is left as it is.
+        Dim lastBackup As DateTime
+        If DateTime.TryParse(Utilities.getLastBackupStatus(conString, dbName, bkpType), lastBackup) AndAlso lastBackup < DateTime.Today.AddDays(-3) Then
             Utilities.updateBackupDate(conString, dbName, bkpType)
         End If
     End Sub

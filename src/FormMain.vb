@@ -230,6 +230,8 @@ Partial Public Class FormMain
 
                 Dim fpath As String = backupCnf.Folder
                 For Each filename As String In bakfiles
+                    ' The slots of databases whose backup failed are empty.
+                    If filename Is Nothing Then Continue For
                     ' Drops ".bak" and adds ".7z", e.g. "Sales-<stamp>-FULL-Sch.bak" becomes
                     ' "Sales-<stamp>-FULL-Sch.7z".
                     objMainForm.compressBackupFile(fpath & "\" & filename, fpath & "\" & filename.Substring(0, filename.Length - 4) & ".7z")

@@ -34,6 +34,30 @@ Public Class ScheduleTests
     End Sub
 
     <Fact>
+    Public Sub ScheduledFullBackupGoesOnPastADatabaseThatFails()
+        Dim env As New Env
+        Dim database As String = Env.NewDatabase(True)
+        Dim offline As String = Env.NewDatabase()
+        Dim folder As String = env.Folder("Backup/Schedule/Full")
+        Dim mirror As String = env.Folder("Mirror/Schedule/Full")
+        Dim config As New BackupConfig With {.Folder = folder, .MirrorFolder = mirror, .MirrorFolder1 = "", .SourceServer = Env.Server, .SourceLoginSecure = False, .SourceLogin = "sa", .SourcePassword = Env.Password, .BackupType = BackupConfig.BackupTypes.Full, .CompressBackup = True, .BackupDeleteType = BackupConfig.deleteTypes.Files, .DeleteAfter = 200}
+        config.Databases.AddRange({"[" & database & "]", "[" & offline & "]"})
+        Call New XmlHelper("EVVAZO").Save(config, Path.Combine(env.Settings, "full.dat"))
+        Env.Sql("master", "ALTER DATABASE [" & offline & "] SET OFFLINE WITH ROLLBACK IMMEDIATE")
+        Dim history As String = Path.Combine(Application.StartupPath, "BackupLog", "HISTORY_FULL_LOG_Schedule.log")
+        IO.File.Delete(history)
+
+        Dim driver As New Driver
+        Env.Start(driver, "-FULL")
+        driver.WaitFor(Function() driver.Shown().Contains("Exception"), 10)
+        Dim archive As String = Path.GetFileName(Env.OnlyFile(folder, database & "-*-FULL-Sch.7z"))
+        Assert.True(IO.File.Exists(Path.Combine(mirror, archive)))
+        Dim log As String = IO.File.ReadAllText(history)
+        Assert.Contains("Full backup Database [" & offline & "] failed", log)
+        Assert.Contains("Full Backup completed successfully", log)
+    End Sub
+
+    <Fact>
     Public Sub ScheduledLogBackupRestoresOnTheSecondaryServer()
         Dim env As New Env
         Dim database As String = Env.NewDatabase(True)
