@@ -323,8 +323,8 @@ Partial Public Class FormMain
     End Sub
 
     Private Sub setManualParams(ByVal params() As String)
-        Dim bkConfig As BackupConfig
-        Dim connect() As String = Nothing
+        Dim bkConfig As New BackupConfig
+        Dim connect() As String = {}
         Me._sourceLoginSecure = False
         For Each item As String In params
             If item.ToLower.StartsWith("server") Then

@@ -24,6 +24,24 @@ Public Class CommandLineTests
     End Sub
 
     <Fact>
+    Public Sub ManualWithoutAUsableDatabaseOrWithAWrongPasswordStillOpensTheWindow()
+        Dim database As String = Env.NewDatabase()
+        Dim states As New List(Of String)
+        Dim driver As New Driver
+        driver.OnForm(Of FormMain)(Sub(main)
+                                       states.Add(main.ButtonSourceConnect.Text & " " & main.CheckedListBoxDataBases.CheckedItems.Count)
+                                       main.Close()
+                                   End Sub)
+        Dim args As String() = Env.Manual("-MANUAL", database & "_P")
+        Env.Start(driver, args)
+        Env.Start(driver, args.Where(Function(a) Not a.StartsWith("db:")).ToArray)
+        args(4) = "pwd:wrong"
+        Env.Start(driver, args)
+        Assert.Equal({"Disconnect 0", "Disconnect 0", "Connect 0"}, states)
+        Assert.Contains("Login failed for user 'sa'", driver.Shown())
+    End Sub
+
+    <Fact>
     Public Sub UnknownSwitchGivesTheNotice()
         Dim driver As New Driver
         Env.Start(driver, "-weekly")
