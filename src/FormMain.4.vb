@@ -396,11 +396,11 @@ Partial Public Class FormMain
         _connection.StatementTimeout = 0
         Try
             Cursor = Cursors.WaitCursor
-            ' A failed connect only shows the message; the method then carries on with the
-            ' enumeration.
+            ' A failed connect shows the message, and the window opens not connected.
             _connection.Connect()
         Catch ex As Exception
             MessageBox.Show(ex.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            Return
         Finally
             Cursor = Cursors.Default
         End Try
@@ -509,6 +509,7 @@ Partial Public Class FormMain
             _connection.Connect()
         Catch ex As Exception
             MessageBox.Show(ex.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            Return
         Finally
             Cursor = Cursors.Default
         End Try
