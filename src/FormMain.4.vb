@@ -518,9 +518,10 @@ Partial Public Class FormMain
         For Each _db As Database In _server.Databases
             Me.CheckedListBoxDataBases.Items.Add(_db, False)
         Next
-        Dim _scheduleDatabases() As String
-        ' For "db:Sales,Hr", connect(1) is "Sales,Hr", which gives {"Sales","Hr"}.
-        _scheduleDatabases = connect(1).Split(New Char() {CType(",", Char)})
+        Dim _scheduleDatabases() As String = {""}
+        ' For "db:Sales,Hr", connect(1) is "Sales,Hr", which gives {"Sales","Hr"}. Without a db
+        ' item no database is checked.
+        If connect IsNot Nothing Then _scheduleDatabases = connect(1).Split(New Char() {CType(",", Char)})
         For Each _backup As String In _scheduleDatabases
             For x As Integer = 0 To Me.CheckedListBoxDataBases.Items.Count - 1
                 If Me.CheckedListBoxDataBases.Items(x).ToString.ToLower = "[" & _backup.ToLower & "]" Then
