@@ -158,7 +158,7 @@ Partial Public Class FormMain
                     smoBackup.Initialize = True
                     smoBackup.PercentCompleteNotification = 10
                     smoBackup.Checksum = CheckBoxCheckSum.Checked
-                    _progressForm.ProgressBar1.Value += 5
+                    _progressForm.ProgressBar1.Increment(5)
                     _progressForm.Label1.Text = "Manual backup of database " & database.ToString() & "..."
                     Application.DoEvents()
                     smoBackup.CopyOnly = True
@@ -179,12 +179,12 @@ Partial Public Class FormMain
 
             If chkZipCompress.Checked Then ' if the Database Full Backup Zipping is checked By DBA
                 For Each bfile As String In backupFiles
-                    _progressForm.ProgressBar1.Minimum = backupFiles.Length : _progressForm.ProgressBar1.Value += 2
+                    _progressForm.ProgressBar1.Minimum = backupFiles.Length : _progressForm.ProgressBar1.Increment(2)
                     _progressForm.Label1.Text = "Zip / Compressing the database " & bfile & "..."
                     compressBackupFile(bfile)
                     If CheckBoxVerify.Checked Then
                         Try
-                            _progressForm.ProgressBar1.Value += 2
+                            _progressForm.ProgressBar1.Increment(2)
                             _progressForm.Label1.Text = "Verifying Manual backup of database " & bfile & "..."
                             Application.DoEvents()
                         Catch ex As Exception
@@ -223,7 +223,7 @@ Partial Public Class FormMain
                 For Each backupFile As String In backupFiles
                     Try
                         If File.Exists(CheckPath(backupPath) + "\" + backupFile) Then
-                            _progressForm.ProgressBar1.Minimum = backupFiles.Length : _progressForm.ProgressBar1.Value += 1
+                            _progressForm.ProgressBar1.Minimum = backupFiles.Length : _progressForm.ProgressBar1.Increment(1)
                             _progressForm.Label1.Text = "Copying the database to mirror folders...."
                             file7z = backupFile.Substring(0, backupFile.Length - 4) & ".7z"
 
@@ -307,11 +307,11 @@ Partial Public Class FormMain
             End If
             logText += vbCrLf
             Application.DoEvents()
-            _progressForm.ProgressBar1.Value += 2
+            _progressForm.ProgressBar1.Increment(2)
             Application.DoEvents()
             If CheckBoxEmail.Checked Then
                 Application.DoEvents()
-                _progressForm.ProgressBar1.Value += 2
+                _progressForm.ProgressBar1.Increment(2)
                 _progressForm.Label1.Text = "Sending email..."
                 Application.DoEvents()
                 Dim endTime As DateTime = Now()
@@ -322,7 +322,7 @@ Partial Public Class FormMain
                 End If
             End If
 
-            _progressForm.ProgressBar1.Value += 2
+            _progressForm.ProgressBar1.Increment(2)
             _progressForm.Label1.Text = "Deleting the old backup files..."
 
             If (NumericUpDownDay.Value > 0) Then

@@ -40,6 +40,24 @@ Public Class BackupTests
     End Sub
 
     <Fact>
+    Public Sub ManualBackupOfTenDatabasesWithEveryStepCompletes()
+        Dim env As New Env
+        Dim databases As String() = Enumerable.Range(0, 10).Select(Function(i) Env.NewDatabase(i = 9)).ToArray
+        Dim folder As String = env.Folder("Backup/Manual")
+        Dim driver As New Driver
+        driver.OnForm(Of FormMain)(Sub(main)
+                                       main.TextBoxFolder.Text = folder
+                                       main.TextBoxMirrorFolder.Text = env.Folder("Mirror/Manual")
+                                       main.chkZipCompress.Checked = True
+                                       main.CheckBoxVerify.Checked = True
+                                       main.buttonMBackup.PerformClick()
+                                   End Sub)
+        Env.Start(driver, Env.Manual("-MANUAL", databases))
+        Assert.Contains("Manual backup successfully done", driver.Shown())
+        Assert.Equal(10, Directory.GetFiles(folder, "*-CP-Full.7z").Length)
+    End Sub
+
+    <Fact>
     Public Sub OfflineBackupCopiesTheDataFileAndBringsTheDatabaseBack()
         Dim env As New Env
         Dim database As String = Env.NewDatabase(True)
