@@ -115,7 +115,7 @@ Public Class FormSchedule
             MessageBox.Show("Invalid Start Date, Please set valid Date")
             Me.dtStartDt.Focus()
             plValidate = False
-        ElseIf Me.dtStartTM.Value.TimeOfDay < Date.Now.TimeOfDay Then
+        ElseIf Me.dtStartDt.Value.Date = Date.Now.Date AndAlso Me.dtStartTM.Value.TimeOfDay < Date.Now.TimeOfDay Then
             MessageBox.Show("Invalid Schedule Time !!! Please set valid Time")
             Me.dtStartTM.Focus()
             plValidate = False

@@ -98,4 +98,26 @@ Public Class ScheduleTests
         Env.Start(driver, Env.Manual("-MANUAL", database))
         Env.OnlyFile(folder, database & "-*-TRAN-Sch.bak")
     End Sub
+
+    <Fact>
+    Public Sub ViewSchedSettingsSchedulesALaterDayAtAnEarlierHour()
+        Dim env As New Env
+        Dim database As String = Env.NewDatabase(True)
+        ' Midnight, an hour before the clock's, of a day to come.
+        Dim start As New Date(Today.Year + 1, 1, 5)
+        Dim driver As New Driver
+        driver.OnForm(Of FormSchedule)(Sub(schedule)
+                                           schedule.dtStartDt.Value = start
+                                           schedule.dtStartTM.Value = start
+                                           schedule.buttonOK.PerformClick()
+                                       End Sub)
+        driver.OnForm(Of FormMain)(Sub(main)
+                                       main.buttonVwSched.PerformClick()
+                                       main.Close()
+                                   End Sub)
+        Env.Start(driver, Env.Manual("-MANUAL", database))
+
+        Assert.Contains("backup has been successfully scheduled", driver.Shown())
+        Assert.Equal(start, CDate(Env.Sql(database, "SELECT StartTime FROM SMSMast WHERE SMSMastID = '#FULLBK'")))
+    End Sub
 End Class
