@@ -73,9 +73,9 @@ Public Class FormSchedule
                 ' The command was reused by the recovery checks, so their parameters are cleared
                 ' first.
                 dbCommand.Parameters.Clear()
-                dbCommand.Parameters.AddWithValue("@StartDt", CStr(StartDt))
-                dbCommand.Parameters.AddWithValue("@Mins", CStr(mins))
-                dbCommand.Parameters.AddWithValue("@LastExDt", CStr(StartDt.AddMinutes(-1)))
+                dbCommand.Parameters.AddWithValue("@StartDt", StartDt)
+                dbCommand.Parameters.AddWithValue("@Mins", mins)
+                dbCommand.Parameters.AddWithValue("@LastExDt", StartDt.AddMinutes(-1))
                 dbCommand.ExecuteNonQuery()
                 post = True
             Catch ex As Exception

@@ -100,11 +100,13 @@ Public Class ScheduleTests
     End Sub
 
     <Fact>
-    Public Sub ViewSchedSettingsSchedulesALaterDayAtAnEarlierHour()
+    Public Sub ViewSchedSettingsSchedulesALaterDayAtAnEarlierHourInTheUsersDateFormat()
         Dim env As New Env
         Dim database As String = Env.NewDatabase(True)
-        ' Midnight, an hour before the clock's, of a day to come.
+        ' Midnight, an hour before the clock's, of a day to come, picked where the day comes before the month.
         Dim start As New Date(Today.Year + 1, 1, 5)
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-GB")
         Dim driver As New Driver
         driver.OnForm(Of FormSchedule)(Sub(schedule)
                                            schedule.dtStartDt.Value = start
@@ -115,7 +117,11 @@ Public Class ScheduleTests
                                        main.buttonVwSched.PerformClick()
                                        main.Close()
                                    End Sub)
-        Env.Start(driver, Env.Manual("-MANUAL", database))
+        Try
+            Env.Start(driver, Env.Manual("-MANUAL", database))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
 
         Assert.Contains("backup has been successfully scheduled", driver.Shown())
         Assert.Equal(start, CDate(Env.Sql(database, "SELECT StartTime FROM SMSMast WHERE SMSMastID = '#FULLBK'")))
