@@ -53,8 +53,8 @@ Public Class FormSchedule
                 ' Drops the last character of dbs and splits the rest on commas; each entry then
                 ' loses its first and last character. An empty dbs, or an entry shorter than two
                 ' characters, throws here or below.
-                dbs = dbs.Substring(0, dbs.Length - 1)
-                Dim dbChk As String() = dbs.Split(","c)
+                Dim dbList As String = dbs.Substring(0, dbs.Length - 1)
+                Dim dbChk As String() = dbList.Split(","c)
 
                 If Me.txtBKType.Text.ToLower = "transaction" Then
                     For Each s As String In dbChk
