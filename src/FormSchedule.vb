@@ -157,7 +157,7 @@ Public Class FormSchedule
                 MessageBox.Show(ex.ToString)
             End Try
         End If
-        Return ret.ToString.ToUpper
+        Return Convert.ToString(ret).ToUpper
     End Function
 
     Private Shared Sub setDbRecovery(ByVal command As SqlCommand, ByVal dbName As String)
