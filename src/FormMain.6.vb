@@ -293,7 +293,7 @@ Partial Public Class FormMain
                     delFiles = Nothing
 
                     If Directory.Exists(bkTypeSetting.Folder) Then
-                        dbFiles = My.Computer.FileSystem.GetFiles(bkTypeSetting.Folder, Microsoft.VisualBasic.FileIO.SearchOption.SearchTopLevelOnly, (Replace(Replace(dbName.ToString, "[", ""), "]", "") & "*" & "Sch" & ".bak"))
+                        dbFiles = My.Computer.FileSystem.GetFiles(bkTypeSetting.Folder, Microsoft.VisualBasic.FileIO.SearchOption.SearchTopLevelOnly, (Replace(Replace(dbName.ToString, "[", ""), "]", "") & "-*" & "Sch" & ".bak"))
                     End If
                     If (dbFiles Is Nothing) Then
                         Exit Function

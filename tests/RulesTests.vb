@@ -95,4 +95,26 @@ Public Class RulesTests
         Assert.Contains("Database '" & database & "' cannot be opened because it is offline", failing.Shown())
         Assert.Empty(Directory.GetFiles(Path.Combine(folder, "gone")))
     End Sub
+
+    <Fact>
+    Public Sub DeleteOldFilesByCountLeavesTheBackupsOfADatabaseWithALongerName()
+        Dim env As New Env
+        Dim folder As String = env.Folder("Schedule/Full")
+        Dim config As New BackupConfig With {.Folder = folder, .MirrorFolder = "", .MirrorFolder1 = "", .DeleteAfter = 3, .BackupDeleteType = BackupConfig.deleteTypes.Files}
+        config.Databases.AddRange({"[Sales]", "[Sales2]"})
+        Call New XmlHelper("EVVAZO").Save(config, Path.Combine(env.Settings, "full.dat"))
+        Dim oldest As String = Nothing
+        For age As Integer = 1 To 5
+            oldest = OldFile(folder, "Sales-2026-11-0" & age & "-02-00-00-FULL-Sch.bak", age)
+        Next
+        Dim other As String() = {OldFile(folder, "Sales2-2026-10-10-02-00-00-FULL-Sch.bak", 10), OldFile(folder, "Sales2-2026-10-11-02-00-00-FULL-Sch.bak", 11)}
+        Dim driver As New Driver
+        driver.OnForm(Of FormMain)(Sub(main)
+                                       driver.WaitFor(Function() Not IO.File.Exists(oldest), 10)
+                                       main.Close()
+                                   End Sub)
+        Env.Start(driver)
+        Assert.False(IO.File.Exists(oldest))
+        Assert.True(other.All(Function(f) IO.File.Exists(f)))
+    End Sub
 End Class
