@@ -392,7 +392,7 @@ Partial Public Class FormMain
 
                 For Each dbName As String In bkTypeSetting.Databases
                     If Directory.Exists(bkTypeSetting.Folder) Then
-                        delFiles = My.Computer.FileSystem.GetFiles(bkTypeSetting.Folder, Microsoft.VisualBasic.FileIO.SearchOption.SearchTopLevelOnly, (Replace(Replace(dbName.ToString, "[", ""), "]", "") & "TRAN-" & "Sch" & ".bak"))
+                        delFiles = My.Computer.FileSystem.GetFiles(bkTypeSetting.Folder, Microsoft.VisualBasic.FileIO.SearchOption.SearchTopLevelOnly, (Replace(Replace(dbName.ToString, "[", ""), "]", "") & "-*TRAN-" & "Sch" & ".bak"))
                     End If
 
                     Dim delFileInfo As New System.Collections.ArrayList()
@@ -405,7 +405,7 @@ Partial Public Class FormMain
                         delFileInfo.Add(di)
                     Next
                     delFileInfo.Sort()
-                    Dim compareDate As DateTime = CType(delFileInfo.Item(keepFiles), DeleteFileInfo).FileDate
+                    Dim compareDate As DateTime = DateAdd(DateInterval.Day, bkTypeSetting.DeleteAfter * -1, Date.Now.Date)
 
                     Dim cnt As Integer = 1
 
@@ -432,7 +432,7 @@ Partial Public Class FormMain
                     End If
 
                     If Directory.Exists(bkTypeSetting.MirrorFolder1) Then
-                        delFiles = My.Computer.FileSystem.GetFiles(bkTypeSetting.MirrorFolder1, Microsoft.VisualBasic.FileIO.SearchOption.SearchTopLevelOnly, (Replace(Replace(dbName.ToString, "[", ""), "]", "") & "TRAN-" & "Sch" & ".bak"))
+                        delFiles = My.Computer.FileSystem.GetFiles(bkTypeSetting.MirrorFolder1, Microsoft.VisualBasic.FileIO.SearchOption.SearchTopLevelOnly, (Replace(Replace(dbName.ToString, "[", ""), "]", "") & "-*TRAN-" & "Sch" & ".bak"))
                         For Each delFile As String In delFiles
                             ' Get the information for each file   
                             Dim fi As System.IO.FileInfo = My.Computer.FileSystem.GetFileInfo(delFile)
