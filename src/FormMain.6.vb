@@ -394,6 +394,9 @@ Partial Public Class FormMain
                     If Directory.Exists(bkTypeSetting.Folder) Then
                         delFiles = My.Computer.FileSystem.GetFiles(bkTypeSetting.Folder, Microsoft.VisualBasic.FileIO.SearchOption.SearchTopLevelOnly, (Replace(Replace(dbName.ToString, "[", ""), "]", "") & "-*TRAN-" & "Sch" & ".bak"))
                     End If
+                    If (delFiles Is Nothing) Then
+                        Exit Function
+                    End If
 
                     Dim delFileInfo As New System.Collections.ArrayList()
 

@@ -169,4 +169,22 @@ Public Class WindowTests
         Env.Start(driver)
         Assert.Contains("started", IO.File.ReadAllText(log))
     End Sub
+
+    <Fact>
+    Public Sub DeleteOldFilesFinishesWhenTheTransactionFolderIsMissing()
+        Dim env As New Env
+        Dim config As New BackupConfig With {.Folder = env.Folder("Schedule/Full"), .DeleteAfter = 5, .BackupDeleteType = BackupConfig.deleteTypes.Days}
+        config.Databases.Add("[Sales]")
+        Call New XmlHelper("EVVAZO").Save(config, Path.Combine(env.Settings, "full.dat"))
+        config.BackupType = BackupConfig.BackupTypes.Transaction
+        config.Folder = Path.Combine(env.Root, "Schedule/Tran")
+        Call New XmlHelper("EVVAZO").Save(config, Path.Combine(env.Settings, "transaction.dat"))
+        Dim driver As New Driver
+        driver.OnForm(Of FormMain)(Sub(main)
+                                       main.ButtonDelBackup.PerformClick()
+                                       main.Close()
+                                   End Sub)
+        Env.Start(driver)
+        Assert.Contains("No Transaction backup files deleted...", driver.Shown())
+    End Sub
 End Class
