@@ -120,9 +120,9 @@ Partial Public Class FormMain
 
         Dim backupFiles As System.Collections.ObjectModel.ReadOnlyCollection(Of String) = _
            My.Computer.FileSystem.GetFiles(dbPath, _
-                          Microsoft.VisualBasic.FileIO.SearchOption.SearchTopLevelOnly, "dbName*.*")
+                          Microsoft.VisualBasic.FileIO.SearchOption.SearchTopLevelOnly, dbName & "-*.bak")
         Dim delFileInfo As New System.Collections.ArrayList()
-        If (backupFiles.Count > 0) Then
+        If (backupFiles.Count > keepFiles) Then
             For Each bkFile As String In backupFiles
                 Dim delf As System.IO.FileInfo = My.Computer.FileSystem.GetFileInfo(bkFile)
                 ' Get the information for each file   
@@ -133,8 +133,7 @@ Partial Public Class FormMain
             Next
 
             delFileInfo.Sort()
-            ' Index 7 is the eighth sorted entry, so at least eight files must match; fewer throws
-            ' an ArgumentOutOfRangeException.
+            ' Index 7 is the eighth sorted entry, so the eight newest backups are kept.
             Dim compareDate As DateTime = CType(delFileInfo.Item(keepFiles), DeleteFileInfo).FileDate
             Dim cnt As Integer = 1
 

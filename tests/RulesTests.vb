@@ -139,4 +139,27 @@ Public Class RulesTests
         Assert.False(IO.File.Exists(oldMirror))
         Assert.True(recent.All(Function(f) IO.File.Exists(f)))
     End Sub
+
+    <Fact>
+    Public Sub DeleteOldFilesKeepsTheEightNewestSystemDatabaseBackups()
+        Dim env As New Env
+        Dim folder As String = env.Folder("Schedule/Full")
+        Dim config As New BackupConfig With {.Folder = folder, .DeleteAfter = 5, .BackupDeleteType = BackupConfig.deleteTypes.Days}
+        config.Databases.Add("[Sales]")
+        Call New XmlHelper("EVVAZO").Save(config, Path.Combine(env.Settings, "full.dat"))
+        Dim msdb As New List(Of String)
+        For age As Integer = 1 To 9
+            msdb.Add(OldFile(folder, "msdb-2026-11-0" & age & "-02-00-00.bak", age))
+        Next
+        Dim master As String = OldFile(folder, "master-2026-11-01-02-00-00.bak", 30)
+        Dim driver As New Driver
+        driver.OnForm(Of FormMain)(Sub(main)
+                                       driver.WaitFor(Function() Not IO.File.Exists(msdb(8)), 10)
+                                       main.Close()
+                                   End Sub)
+        Env.Start(driver)
+        Assert.False(IO.File.Exists(msdb(8)))
+        Assert.True(msdb.Take(8).All(Function(f) IO.File.Exists(f)))
+        Assert.True(IO.File.Exists(master))
+    End Sub
 End Class
