@@ -101,7 +101,7 @@ Partial Public Class FormMain
             bk.SqlBackup(sourceServer)
 
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub

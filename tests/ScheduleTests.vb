@@ -126,4 +126,26 @@ Public Class ScheduleTests
         Assert.Contains("backup has been successfully scheduled", driver.Shown())
         Assert.Equal(start, CDate(Env.Sql(database, "SELECT StartTime FROM SMSMast WHERE SMSMastID = '#FULLBK'")))
     End Sub
+
+    <Fact>
+    Public Sub ScheduledFullBackupLogsAFailedSystemDatabaseBackup()
+        Dim env As New Env
+        Dim database As String = Env.NewDatabase(True)
+        Dim folder As String = env.Folder("Backup/Schedule/Full")
+        SaveScheduleInWindow(database, folder, env.Folder("Mirror/Schedule/Full"))
+        ' The server cannot write msdb's backup file: a folder takes its name for the next minutes.
+        Dim start As Date = Now
+        For second As Integer = 0 To 300
+            Directory.CreateDirectory(Path.Combine(folder, "msdb-" & start.AddSeconds(second).ToString("yyyy-MM-dd-HH-mm-ss") & ".bak"))
+        Next
+        Dim history As String = Path.Combine(Application.StartupPath, "BackupLog", "HISTORY_FULL_LOG_Schedule.log")
+        IO.File.Delete(history)
+
+        Env.Start(New Driver, "-FULL")
+
+        Dim log As String = IO.File.ReadAllText(history)
+        Assert.Contains("Full backup Database [" & database & "]", log)
+        Assert.Contains("Unknown error Backup failed", log)
+        Assert.DoesNotContain("Full Backup completed successfully", log)
+    End Sub
 End Class
