@@ -421,7 +421,7 @@ Partial Public Class FormMain
                         cnt = cnt + 1
                     Next
                     If Directory.Exists(bkTypeSetting.MirrorFolder) Then
-                        delFiles = My.Computer.FileSystem.GetFiles(bkTypeSetting.MirrorFolder, Microsoft.VisualBasic.FileIO.SearchOption.SearchTopLevelOnly, (Replace(Replace(dbName.ToString, "[", ""), "]", "") & "*" & "TRAN-" & "Sch" & ".bak"))
+                        delFiles = My.Computer.FileSystem.GetFiles(bkTypeSetting.MirrorFolder, Microsoft.VisualBasic.FileIO.SearchOption.SearchTopLevelOnly, (Replace(Replace(dbName.ToString, "[", ""), "]", "") & "-*" & "TRAN-" & "Sch" & ".bak"))
                         For Each delFile As String In delFiles
                             Dim fi As System.IO.FileInfo = My.Computer.FileSystem.GetFileInfo(delFile)
 

@@ -123,12 +123,13 @@ Public Class RulesTests
         Dim env As New Env
         Dim folder As String = env.Folder("Schedule/Tran")
         Dim mirror As String = env.Folder("Mirror2/Tran")
-        Dim config As New BackupConfig With {.Folder = folder, .MirrorFolder = "", .MirrorFolder1 = mirror, .DeleteAfter = 5, .BackupDeleteType = BackupConfig.deleteTypes.Days, .BackupType = BackupConfig.BackupTypes.Transaction}
+        Dim config As New BackupConfig With {.Folder = folder, .MirrorFolder = env.Folder("Mirror1/Tran"), .MirrorFolder1 = mirror, .DeleteAfter = 5, .BackupDeleteType = BackupConfig.deleteTypes.Days, .BackupType = BackupConfig.BackupTypes.Transaction}
         config.Databases.Add("[Sales]")
         Call New XmlHelper("EVVAZO").Save(config, Path.Combine(env.Settings, "transaction.dat"))
         Dim old As String = OldFile(folder, "Sales-2026-11-01-02-00-00-TRAN-Sch.bak", 10)
         Dim oldMirror As String = OldFile(mirror, "Sales-2026-11-01-02-00-00-TRAN-Sch.bak", 10)
         Dim recent As String() = {OldFile(folder, "Sales-2026-12-13-02-00-00-TRAN-Sch.bak", 2), OldFile(folder, "Sales-2026-12-14-02-00-00-TRAN-Sch.bak", 1)}
+        Dim otherDatabase As String = OldFile(config.MirrorFolder, "Sales2-2026-11-01-02-00-00-TRAN-Sch.bak", 10)
         Dim driver As New Driver
         driver.OnForm(Of FormMain)(Sub(main)
                                        driver.WaitFor(Function() Not IO.File.Exists(oldMirror), 10)
@@ -138,6 +139,7 @@ Public Class RulesTests
         Assert.False(IO.File.Exists(old))
         Assert.False(IO.File.Exists(oldMirror))
         Assert.True(recent.All(Function(f) IO.File.Exists(f)))
+        Assert.True(IO.File.Exists(otherDatabase))
     End Sub
 
     <Fact>
