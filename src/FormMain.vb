@@ -217,9 +217,15 @@ Partial Public Class FormMain
             'msdb is the SQL Server Agent database, it contains the backup & restore tables...so storing the msdb db at the database location
             If backupStatus = "Full" Then
                 ' System databases are backed up only on full runs, into the same folder as the
-                ' user backups.
-                BackupDatabase(server, "msdb", backupCnf.Folder)
-                BackupDatabase(server, "master", backupCnf.Folder)
+                ' user backups. A failure is logged as for the user databases, and the run goes on.
+                For Each systemDatabase As String In {"msdb", "master"}
+                    Try
+                        BackupDatabase(server, systemDatabase, backupCnf.Folder)
+                    Catch ex As Exception
+                        noErrorflag = False
+                        backupLogText = backupLogText & backupStatus & " backup Database " & systemDatabase & " failed " & If(ex.InnerException, ex).Message.ToString & " @" & Date.Now.ToString & vbNewLine
+                    End Try
+                Next
             End If
 
             If backupStatus = "Full" AndAlso backupCnf.CompressBackup Then

@@ -132,7 +132,8 @@ Public Class ScheduleTests
         Dim env As New Env
         Dim database As String = Env.NewDatabase(True)
         Dim folder As String = env.Folder("Backup/Schedule/Full")
-        SaveScheduleInWindow(database, folder, env.Folder("Mirror/Schedule/Full"))
+        Dim mirror As String = env.Folder("Mirror/Schedule/Full")
+        SaveScheduleInWindow(database, folder, mirror)
         ' The server cannot write msdb's backup file: a folder takes its name for the next minutes.
         Dim start As Date = Now
         For second As Integer = 0 To 300
@@ -145,7 +146,8 @@ Public Class ScheduleTests
 
         Dim log As String = IO.File.ReadAllText(history)
         Assert.Contains("Full backup Database [" & database & "]", log)
-        Assert.Contains("Unknown error Backup failed", log)
-        Assert.DoesNotContain("Full Backup completed successfully", log)
+        Assert.Contains("Full backup Database msdb failed", log)
+        Env.OnlyFile(folder, "master-*.bak")
+        Assert.True(IO.File.Exists(Path.Combine(mirror, Path.GetFileName(Env.OnlyFile(folder, database & "-*-FULL-Sch.bak")))))
     End Sub
 End Class
