@@ -318,7 +318,7 @@ Module Utilities
         Catch ex As Exception
             MessageBox.Show("ConString :" & conStr & "Error : " & ex.ToString)
         End Try
-        If myData.Tables.Count > 0 And myData.Tables(0).Rows.Count() > 0 Then
+        If myData.Tables.Count > 0 AndAlso myData.Tables(0).Rows.Count() > 0 Then
             scheduleconfig.SourceServer = currentConfig.SourceServer
             scheduleconfig.SourceLogin = currentConfig.SourceLogin
             scheduleconfig.SourcePassword = currentConfig.SourcePassword

@@ -32,6 +32,23 @@ Public Class RulesTests
     End Sub
 
     <Fact>
+    Public Sub DeleteOldFilesShowsTheErrorWhenTheConnectedDatabaseHasNoSettings()
+        Dim env As New Env
+        Dim config As New BackupConfig With {.Folder = env.Folder("Schedule/Full"), .SourceServer = Env.Server, .SourceLoginSecure = False, .SourceLogin = "sa", .SourcePassword = Env.Password, .ConnectDB = Env.NewDatabase()}
+        config.Databases.Add("[Sales]")
+        Dim driver As New Driver
+        driver.OnForm(Of FormMain)(Sub(main)
+                                       ' Written once the window is open, so that only the button reads it.
+                                       Call New XmlHelper("EVVAZO").Save(config, Path.Combine(env.Settings, "full.dat"))
+                                       main.ButtonDelBackup.PerformClick()
+                                       main.Close()
+                                   End Sub)
+        Env.Start(driver)
+        Assert.Contains("ConString :", driver.Shown())
+        Assert.Contains("Deleting Process completed... No Full backup files deleted...", driver.Shown())
+    End Sub
+
+    <Fact>
     Public Sub SaveScheduleIsRefusedWithoutADatabaseOrAnExistingFolder()
         Dim env As New Env
         Dim database As String = Env.NewDatabase(True)
