@@ -422,7 +422,7 @@ Module Utilities
         Catch ex As Exception
             MessageBox.Show("ConString :" & conStr & "Error : " & ex.ToString)
         End Try
-        If manualData.Tables.Count > 0 And manualData.Tables(0).Rows.Count() > 0 Then
+        If manualData.Tables.Count > 0 AndAlso manualData.Tables(0).Rows.Count() > 0 Then
             For Each row As DataRow In manualData.Tables(0).Rows
                 If row("ConfigCode").ToString() = "1" Then      '1 is config code for folder
                     'Folder found save to backupconfig object
