@@ -703,7 +703,7 @@ Module Utilities
                     logMessage = logMessage & "Restore to Secondary server failed !!!" & vbCrLf
                     logMessage = logMessage & "==================< End of Restore Server Log >==================" & vbCrLf
                     My.Computer.FileSystem.WriteAllText(logFile, logMessage, True)
-                    MsgBox("Restore to Secondary Server failed !" + vbCrLf + ex.Message & vbCrLf & ex.InnerException.ToString, MsgBoxStyle.Critical, "Backup-Restore")
+                    MsgBox("Restore to Secondary Server failed !" + vbCrLf + ex.Message & vbCrLf & ex.InnerException?.ToString, MsgBoxStyle.Critical, "Backup-Restore")
                     svrRestore = Nothing
                     Exit Function
                 End Try
