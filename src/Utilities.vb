@@ -467,7 +467,7 @@ Module Utilities
 
         If isConnectionAvailable() Then
             Dim dtcomp As DataSet = getCompanyDetail(conString)
-            If dtcomp.Tables.Count > 0 And dtcomp.Tables(0).Rows.Count > 0 Then
+            If dtcomp.Tables.Count > 0 AndAlso dtcomp.Tables(0).Rows.Count > 0 Then
                 Dim compRow As DataRow = dtcomp.Tables(0).Rows(0)
                 Dim qryStr As String = String.Empty
                 qryStr = String.Format("{0}~{1}~{2}~{3}~{4}~{5}", compRow("PhId").ToString(), encryptText(compRow("AisCustomerId").ToString(), "SHARED_SECRET_PLACEHOLDER"), compRow("Name").ToString(), compRow("CompanyName").ToString(), compRow("PhoneNo").ToString(), lastBkDt)
