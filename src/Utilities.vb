@@ -53,7 +53,7 @@ Module Utilities
         Dim sToVal As String
         Dim sName As String
         Dim sCCVal As String
-        If configDS.Tables.Count > 0 And configDS.Tables(0).Rows.Count() > 0 Then
+        If configDS.Tables.Count > 0 AndAlso configDS.Tables(0).Rows.Count() > 0 Then
 
             For Each row As DataRow In configDS.Tables(0).Rows
                 If row("ConfigCode").ToString().ToUpper() = "HOST" Then
@@ -640,7 +640,7 @@ Module Utilities
                 Dim strFilePath As String = String.Empty
                 'Fill the server settings parameters
                 Dim serConfigDS As DataSet = fillConfigSub(conString, "#CM673")
-                If Not serConfigDS Is Nothing And serConfigDS.Tables.Count > 0 And serConfigDS.Tables(0).Rows.Count() > 0 Then
+                If Not serConfigDS Is Nothing AndAlso serConfigDS.Tables.Count > 0 AndAlso serConfigDS.Tables(0).Rows.Count() > 0 Then
                     For r As Integer = 0 To serConfigDS.Tables(0).Rows.Count() - 1
                         Dim sConfigCode As String = serConfigDS.Tables(0).Rows(r)("ConfigCode").ToString()
                         Dim sValue As String = serConfigDS.Tables(0).Rows(r)("AnyValue").ToString()
