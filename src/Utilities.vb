@@ -712,6 +712,7 @@ Module Utilities
                 logMessage = logMessage & "==================< End of Restore Server Log >==================" & vbCrLf
                 My.Computer.FileSystem.WriteAllText(logFile, logMessage, True)
                 MsgBox("Restore to Secondary Server successfully done", MsgBoxStyle.Information, "Backup-Restore")
+                RestoreServerDB = True
 
             End If
         End If
