@@ -841,7 +841,7 @@ Module Utilities
             For Each sDBName As String In bc.Databases
                 strDBNames = strDBNames & "," & sDBName
             Next
-            strDBNames = strDBNames.Substring(1)
+            If strDBNames <> "" Then strDBNames = strDBNames.Substring(1)
             strDBNames = strDBNames.Replace("[", "")
             strDBNames = strDBNames.Replace("]", "")
             cmd1.CommandText = " update ConfigSub set AnyValue= @dbNames WHERE ConfigMastId = '#CM660' and ConfigCode='6'"
@@ -895,7 +895,7 @@ Module Utilities
             For Each sDBName As String In bc.Databases
                 strDBNames = strDBNames & "," & sDBName
             Next
-            strDBNames = strDBNames.Substring(1)
+            If strDBNames <> "" Then strDBNames = strDBNames.Substring(1)
             strDBNames = strDBNames.Replace("[", "")
             strDBNames = strDBNames.Replace("]", "")
             cmd1.CommandText = " update ConfigSub set AnyValue= @dbNames WHERE ConfigMastId = '#CM761' and ConfigCode='6'"
