@@ -473,39 +473,38 @@ Module Utilities
                 qryStr = HttpUtility.UrlEncode(qryStr)
                 Dim reqStr As String = "http://www.vendor.example/wcf/BackupUrl/Default.aspx?QueryStr=" & qryStr
                 Dim req As System.Net.HttpWebRequest = CType(System.Net.WebRequest.Create(reqStr), System.Net.HttpWebRequest)
-                Using response As System.Net.HttpWebResponse = CType(req.GetResponse(), System.Net.HttpWebResponse)
-                    If response.StatusCode = HttpStatusCode.OK Then
-                        Dim length As Long = response.ContentLength
-                        Using client As New WebClient()
-                            Using stream As IO.Stream = client.OpenRead(New Uri(reqStr))
-                                Dim bytesRead As Integer = 0
-                                Dim buffer(length - 1) As Byte
-                                While (InlineAssignHelper(bytesRead, stream.Read(buffer, 0, buffer.Length))) > 0
-                                    Try
+                Dim response As System.Net.HttpWebResponse = CType(req.GetResponse(), System.Net.HttpWebResponse)
+                If response.StatusCode = HttpStatusCode.OK Then
+                    Dim length As Long = response.ContentLength
+                    Using client As New WebClient()
+                        Using stream As IO.Stream = client.OpenRead(New Uri(reqStr))
+                            Dim bytesRead As Integer = 0
+                            Dim buffer(length - 1) As Byte
+                            While (InlineAssignHelper(bytesRead, stream.Read(buffer, 0, buffer.Length))) > 0
+                                Try
 
-                                        Dim tempstr As New IO.MemoryStream
-                                        tempstr.Write(buffer, 0, buffer.Length)
-                                        tempstr.Seek(0, IO.SeekOrigin.Begin)
-                                        'The response holds one serialized string: stream header, string record, message end
-                                        Using bReader As New IO.BinaryReader(tempstr)
-                                            If bReader.ReadByte() = 0 Then
-                                                bReader.ReadBytes(16)
-                                                If bReader.ReadByte() = 6 Then
-                                                    bReader.ReadInt32()
-                                                    wcfValue = bReader.ReadString()
-                                                End If
+                                    Dim tempstr As New IO.MemoryStream
+                                    tempstr.Write(buffer, 0, buffer.Length)
+                                    tempstr.Seek(0, IO.SeekOrigin.Begin)
+                                    'The response holds one serialized string: stream header, string record, message end
+                                    Using bReader As New IO.BinaryReader(tempstr)
+                                        If bReader.ReadByte() = 0 Then
+                                            bReader.ReadBytes(16)
+                                            If bReader.ReadByte() = 6 Then
+                                                bReader.ReadInt32()
+                                                wcfValue = bReader.ReadString()
                                             End If
-                                        End Using
+                                        End If
+                                    End Using
 
-                                    Catch ex As Exception
+                                Catch ex As Exception
 
-                                    End Try
+                                End Try
 
-                                End While
-                            End Using
+                            End While
                         End Using
-                    End If
-                End Using
+                    End Using
+                End If
             End If
         End If
 
