@@ -124,17 +124,18 @@ Module Utilities
         Dim cnt As Integer
 
         Try
-            Using sqlConnection1 As SqlConnection = New SqlConnection(conString)
-                Dim cmd1 As SqlCommand = New SqlCommand()
+            Dim sqlConnection1 As SqlConnection = New SqlConnection(conString)
+            Dim cmd1 As SqlCommand = New SqlCommand()
 
-                cmd1.CommandText = " select ISNULL(ConfigMast.NumValue,0) AS NumValue" & _
-                                   " from ConfigMast" & _
-                                   " where ConfigMast.R=0 and ConfigMast.T=0 and ConfigMast.ConfigMastID=@configID "
-                cmd1.Parameters.AddWithValue("@configID", If(configID, String.Empty))
-                cmd1.Connection = sqlConnection1
-                sqlConnection1.Open()
-                cnt = cmd1.ExecuteScalar
-            End Using
+            cmd1.CommandText = " select ISNULL(ConfigMast.NumValue,0) AS NumValue" & _
+                               " from ConfigMast" & _
+                               " where ConfigMast.R=0 and ConfigMast.T=0 and ConfigMast.ConfigMastID=@configID "
+            cmd1.Parameters.AddWithValue("@configID", If(configID, String.Empty))
+            cmd1.Connection = sqlConnection1
+            sqlConnection1.Open()
+            cnt = cmd1.ExecuteScalar
+
+
         Catch ex As Exception
             MessageBox.Show("ConString-" & conString & "-" & ex.ToString)
         End Try
@@ -158,15 +159,15 @@ Module Utilities
         Try
             strDBS = strDBS.Replace("[", "")
             strDBS = strDBS.Replace("]", "")
-            Using sqlConnection1 As SqlConnection = New SqlConnection(conString)
-                sqlConnection1.Open()
-                Dim cmd1 As SqlCommand = New SqlCommand
-                cmd1.Connection = sqlConnection1
-                cmd1.CommandText = " SELECT top 1 backup_finish_date AS Last_bkupdt from msdb.dbo.backupset" & _
-                                         " WHERE type = '" & bkChar & "' and database_name=@dbName order by backup_finish_date desc"
-                cmd1.Parameters.AddWithValue("@dbName", strDBS)
-                strStatus = cmd1.ExecuteScalar
-            End Using
+            Dim sqlConnection1 As SqlConnection = New SqlConnection(conString)
+            sqlConnection1.Open()
+            Dim cmd1 As SqlCommand = New SqlCommand
+            cmd1.Connection = sqlConnection1
+            cmd1.CommandText = " SELECT top 1 backup_finish_date AS Last_bkupdt from msdb.dbo.backupset" & _
+                                     " WHERE type = '" & bkChar & "' and database_name=@dbName order by backup_finish_date desc"
+            cmd1.Parameters.AddWithValue("@dbName", strDBS)
+            strStatus = cmd1.ExecuteScalar
+
         Catch ex As Exception
             MessageBox.Show(ex.ToString)
         End Try
@@ -576,13 +577,12 @@ Module Utilities
         Dim strDt As String = String.Empty
 
         Try
-            Using sqlConnection1 As SqlConnection = New SqlConnection(conString)
-                Dim cmd1 As SqlCommand = New SqlCommand()
-                sqlConnection1.Open()
-                cmd1.Connection = sqlConnection1
-                cmd1.CommandText = " SELECT top 1 AnyValue from ConfigSub WHERE ConfigSubId='#CFSB_2_13_#H'"
-                strDt = CStr(cmd1.ExecuteScalar)
-            End Using
+            Dim sqlConnection1 As SqlConnection = New SqlConnection(conString)
+            Dim cmd1 As SqlCommand = New SqlCommand()
+            sqlConnection1.Open()
+            cmd1.Connection = sqlConnection1
+            cmd1.CommandText = " SELECT top 1 AnyValue from ConfigSub WHERE ConfigSubId='#CFSB_2_13_#H'"
+            strDt = CStr(cmd1.ExecuteScalar)
         Catch ex As Exception
             MessageBox.Show("ConString :" & conString & "Error : " & ex.ToString)
         End Try
@@ -596,14 +596,13 @@ Module Utilities
     Public Function updateLastWcfNotifyDt(ByVal conString As String, ByVal strLogBkDt As String) As String
         Dim strUpd As String = String.Empty
         Try
-            Using sqlConnection1 As SqlConnection = New SqlConnection(conString)
-                sqlConnection1.Open()
-                Dim cmd1 As New SqlCommand
-                cmd1.Connection = sqlConnection1
-                cmd1.CommandText = " Update ConfigSub set AnyValue=@bkDt, DtValue=@bkDt WHERE ConfigSubId='#CFSB_2_13_#H'"
-                cmd1.Parameters.AddWithValue("@bkDt", If(strLogBkDt, String.Empty))
-                strUpd = cmd1.ExecuteNonQuery()
-            End Using
+            Dim sqlConnection1 As SqlConnection = New SqlConnection(conString)
+            sqlConnection1.Open()
+            Dim cmd1 As New SqlCommand
+            cmd1.Connection = sqlConnection1
+            cmd1.CommandText = " Update ConfigSub set AnyValue=@bkDt, DtValue=@bkDt WHERE ConfigSubId='#CFSB_2_13_#H'"
+            cmd1.Parameters.AddWithValue("@bkDt", If(strLogBkDt, String.Empty))
+            strUpd = cmd1.ExecuteNonQuery()
         Catch ex As Exception
             MessageBox.Show("ConString :" & conString & "Error : " & ex.ToString)
         End Try
@@ -612,14 +611,13 @@ Module Utilities
     Public Function getDatabaseFilePath(conString As String, dbName As String) As String
         Dim filepath As String = String.Empty
         Try
-            Using sqlConnection1 As New SqlConnection(conString)
-                sqlConnection1.Open()
-                Dim cmd1 As New SqlCommand
-                cmd1.Connection = sqlConnection1
-                cmd1.CommandText = " SELECT top 1 filename from dbo.sysdatabases WHERE name=@dbName"
-                cmd1.Parameters.AddWithValue("@dbName", If(dbName, String.Empty))
-                filepath = CType(cmd1.ExecuteScalar(), String)
-            End Using
+            Dim sqlConnection1 As New SqlConnection(conString)
+            sqlConnection1.Open()
+            Dim cmd1 As New SqlCommand
+            cmd1.Connection = sqlConnection1
+            cmd1.CommandText = " SELECT top 1 filename from dbo.sysdatabases WHERE name=@dbName"
+            cmd1.Parameters.AddWithValue("@dbName", If(dbName, String.Empty))
+            filepath = CType(cmd1.ExecuteScalar(), String)
         Catch ex As Exception
             MessageBox.Show(ex.ToString)
         End Try
@@ -723,14 +721,13 @@ Module Utilities
     Public Function getDB_Status(conString As String, strDB As String) As String
         Dim strStatus As String = String.Empty
         Try
-            Using sqlConnection1 As New SqlConnection(conString)
-                sqlConnection1.Open()
-                Dim cmd1 As New SqlCommand
-                cmd1.Connection = sqlConnection1
-                cmd1.CommandText = " SELECT top 1 state_desc from sys.databases WHERE name=@dbName"
-                cmd1.Parameters.AddWithValue("@dbName", If(strDB, String.Empty))
-                strStatus = CType(cmd1.ExecuteScalar(), String)
-            End Using
+            Dim sqlConnection1 As New SqlConnection(conString)
+            sqlConnection1.Open()
+            Dim cmd1 As New SqlCommand
+            cmd1.Connection = sqlConnection1
+            cmd1.CommandText = " SELECT top 1 state_desc from sys.databases WHERE name=@dbName"
+            cmd1.Parameters.AddWithValue("@dbName", If(strDB, String.Empty))
+            strStatus = CType(cmd1.ExecuteScalar(), String)
         Catch ex As Exception
 
         End Try
@@ -792,18 +789,17 @@ Module Utilities
         Try
             strDBName = strDBName.Replace("[", "")
             strDBName = strDBName.Replace("]", "")
-            Using sqlConnection1 As SqlConnection = New SqlConnection(conString)
-                sqlConnection1.Open()
-                Dim cmd1 As SqlCommand = New SqlCommand
-                cmd1.Connection = sqlConnection1
-                cmd1.CommandText = " SELECT top 1 backup_set_id from msdb.dbo.backupset" & _
-                                         " WHERE type = '" & bkChar & "' and database_name=@dbName order by backup_finish_date desc"
-                cmd1.Parameters.AddWithValue("@dbName", strDBName)
-                Dim strSetID As String = CType(cmd1.ExecuteScalar, String)
-                cmd1.CommandText = " update msdb.dbo.backupset set backup_finish_date=getdate() WHERE backup_set_id = @setId"
-                cmd1.Parameters.AddWithValue("@setId", If(strSetID, String.Empty))
-                cmd1.ExecuteNonQuery()
-            End Using
+            Dim sqlConnection1 As SqlConnection = New SqlConnection(conString)
+            sqlConnection1.Open()
+            Dim cmd1 As SqlCommand = New SqlCommand
+            cmd1.Connection = sqlConnection1
+            cmd1.CommandText = " SELECT top 1 backup_set_id from msdb.dbo.backupset" & _
+                                     " WHERE type = '" & bkChar & "' and database_name=@dbName order by backup_finish_date desc"
+            cmd1.Parameters.AddWithValue("@dbName", strDBName)
+            Dim strSetID As String = CType(cmd1.ExecuteScalar, String)
+            cmd1.CommandText = " update msdb.dbo.backupset set backup_finish_date=getdate() WHERE backup_set_id = @setId"
+            cmd1.Parameters.AddWithValue("@setId", If(strSetID, String.Empty))
+            cmd1.ExecuteNonQuery()
         Catch ex As Exception
             MessageBox.Show(ex.ToString)
         End Try
@@ -815,51 +811,50 @@ Module Utilities
     Public Sub updateScheduleSettings(ByVal bc As BackupConfig, ByVal conString As String)
         Dim strDBNames As String = String.Empty
         Try
-            Using sqlConnection1 As SqlConnection = New SqlConnection(conString)
-                sqlConnection1.Open()
-                Dim cmd1 As SqlCommand = New SqlCommand
-                cmd1.Connection = sqlConnection1
-                'Update Folder in configsub with #CM660
-                cmd1.CommandText = " update ConfigSub set AnyValue= @folder WHERE ConfigMastId = '#CM660' and ConfigCode='1'"
-                cmd1.Parameters.AddWithValue("@folder", If(bc.Folder, String.Empty))
-                cmd1.ExecuteNonQuery()
-                'Update MirrorFolder in configsub with #CM660
-                cmd1.CommandText = " update ConfigSub set AnyValue= @mirrorFolder WHERE ConfigMastId = '#CM660' and ConfigCode='2'"
-                cmd1.Parameters.AddWithValue("@mirrorFolder", If(bc.MirrorFolder, String.Empty))
-                cmd1.ExecuteNonQuery()
-                'Update MirrorFolder1 in configsub with #CM660
-                cmd1.CommandText = " update ConfigSub set AnyValue= @mirrorFolder1 WHERE ConfigMastId = '#CM660' and ConfigCode='3'"
-                cmd1.Parameters.AddWithValue("@mirrorFolder1", If(bc.MirrorFolder1, String.Empty))
-                cmd1.ExecuteNonQuery()
-                'Update CompressBackup in configsub with #CM660
-                cmd1.CommandText = " update ConfigSub set AnyValue= '1' WHERE ConfigMastId = '#CM660' and ConfigCode='4'"
-                cmd1.ExecuteNonQuery()
-                'Update Verify  in configsub with #CM660
-                If bc.Verify Then
-                    cmd1.CommandText = " update ConfigSub set AnyValue= '1' WHERE ConfigMastId = '#CM660' and ConfigCode='5'"
-                Else
-                    cmd1.CommandText = " update ConfigSub set AnyValue= '0' WHERE ConfigMastId = '#CM660' and ConfigCode='5'"
-                End If
-                cmd1.ExecuteNonQuery()
-                'Update DB Names in configsub with #CM660
-                For Each sDBName As String In bc.Databases
-                    strDBNames = strDBNames & "," & sDBName
-                Next
-                If strDBNames <> "" Then strDBNames = strDBNames.Substring(1)
-                strDBNames = strDBNames.Replace("[", "")
-                strDBNames = strDBNames.Replace("]", "")
-                cmd1.CommandText = " update ConfigSub set AnyValue= @dbNames WHERE ConfigMastId = '#CM660' and ConfigCode='6'"
-                cmd1.Parameters.AddWithValue("@dbNames", strDBNames)
-                cmd1.ExecuteNonQuery()
+            Dim sqlConnection1 As SqlConnection = New SqlConnection(conString)
+            sqlConnection1.Open()
+            Dim cmd1 As SqlCommand = New SqlCommand
+            cmd1.Connection = sqlConnection1
+            'Update Folder in configsub with #CM660
+            cmd1.CommandText = " update ConfigSub set AnyValue= @folder WHERE ConfigMastId = '#CM660' and ConfigCode='1'"
+            cmd1.Parameters.AddWithValue("@folder", If(bc.Folder, String.Empty))
+            cmd1.ExecuteNonQuery()
+            'Update MirrorFolder in configsub with #CM660
+            cmd1.CommandText = " update ConfigSub set AnyValue= @mirrorFolder WHERE ConfigMastId = '#CM660' and ConfigCode='2'"
+            cmd1.Parameters.AddWithValue("@mirrorFolder", If(bc.MirrorFolder, String.Empty))
+            cmd1.ExecuteNonQuery()
+            'Update MirrorFolder1 in configsub with #CM660
+            cmd1.CommandText = " update ConfigSub set AnyValue= @mirrorFolder1 WHERE ConfigMastId = '#CM660' and ConfigCode='3'"
+            cmd1.Parameters.AddWithValue("@mirrorFolder1", If(bc.MirrorFolder1, String.Empty))
+            cmd1.ExecuteNonQuery()
+            'Update CompressBackup in configsub with #CM660
+            cmd1.CommandText = " update ConfigSub set AnyValue= '1' WHERE ConfigMastId = '#CM660' and ConfigCode='4'"
+            cmd1.ExecuteNonQuery()
+            'Update Verify  in configsub with #CM660
+            If bc.Verify Then
+                cmd1.CommandText = " update ConfigSub set AnyValue= '1' WHERE ConfigMastId = '#CM660' and ConfigCode='5'"
+            Else
+                cmd1.CommandText = " update ConfigSub set AnyValue= '0' WHERE ConfigMastId = '#CM660' and ConfigCode='5'"
+            End If
+            cmd1.ExecuteNonQuery()
+            'Update DB Names in configsub with #CM660
+            For Each sDBName As String In bc.Databases
+                strDBNames = strDBNames & "," & sDBName
+            Next
+            If strDBNames <> "" Then strDBNames = strDBNames.Substring(1)
+            strDBNames = strDBNames.Replace("[", "")
+            strDBNames = strDBNames.Replace("]", "")
+            cmd1.CommandText = " update ConfigSub set AnyValue= @dbNames WHERE ConfigMastId = '#CM660' and ConfigCode='6'"
+            cmd1.Parameters.AddWithValue("@dbNames", strDBNames)
+            cmd1.ExecuteNonQuery()
 
-                'Update DeleteType in configsub with #CM660
-                cmd1.CommandText = " update ConfigSub set AnyValue= '0' WHERE ConfigMastId = '#CM660' and ConfigCode='7'"
-                cmd1.ExecuteNonQuery()
+            'Update DeleteType in configsub with #CM660
+            cmd1.CommandText = " update ConfigSub set AnyValue= '0' WHERE ConfigMastId = '#CM660' and ConfigCode='7'"
+            cmd1.ExecuteNonQuery()
 
-                'Update DeleteAfter in configsub with #CM660(OlderThan)
-                cmd1.CommandText = " update ConfigSub set AnyValue= '" & bc.DeleteAfter.ToString & "' WHERE ConfigMastId = '#CM660' and ConfigCode='8'"
-                cmd1.ExecuteNonQuery()
-            End Using
+            'Update DeleteAfter in configsub with #CM660(OlderThan)
+            cmd1.CommandText = " update ConfigSub set AnyValue= '" & bc.DeleteAfter.ToString & "' WHERE ConfigMastId = '#CM660' and ConfigCode='8'"
+            cmd1.ExecuteNonQuery()
         Catch ex As Exception
             MessageBox.Show(ex.ToString)
         End Try
@@ -870,51 +865,50 @@ Module Utilities
     Public Sub updateManualSettings(ByVal bc As BackupConfig, ByVal conString As String)
         Dim strDBNames As String = String.Empty
         Try
-            Using sqlConnection1 As SqlConnection = New SqlConnection(conString)
-                sqlConnection1.Open()
-                Dim cmd1 As SqlCommand = New SqlCommand
-                cmd1.Connection = sqlConnection1
-                'Update Folder in configsub with #CM761
-                cmd1.CommandText = " update ConfigSub set AnyValue= @folder WHERE ConfigMastId = '#CM761' and ConfigCode='1'"
-                cmd1.Parameters.AddWithValue("@folder", If(bc.Folder, String.Empty))
-                cmd1.ExecuteNonQuery()
-                'Update MirrorFolder in configsub with #CM761
-                cmd1.CommandText = " update ConfigSub set AnyValue= @mirrorFolder WHERE ConfigMastId = '#CM761' and ConfigCode='2'"
-                cmd1.Parameters.AddWithValue("@mirrorFolder", If(bc.MirrorFolder, String.Empty))
-                cmd1.ExecuteNonQuery()
-                'Update MirrorFolder1 in configsub with #CM761
-                cmd1.CommandText = " update ConfigSub set AnyValue= @mirrorFolder1 WHERE ConfigMastId = '#CM761' and ConfigCode='3'"
-                cmd1.Parameters.AddWithValue("@mirrorFolder1", If(bc.MirrorFolder1, String.Empty))
-                cmd1.ExecuteNonQuery()
-                'Update CompressBackup in configsub with #CM761
-                cmd1.CommandText = " update ConfigSub set AnyValue= '1' WHERE ConfigMastId = '#CM761' and ConfigCode='4'"
-                cmd1.ExecuteNonQuery()
-                'Update Verify  in configsub with #CM761
-                If bc.Verify Then
-                    cmd1.CommandText = " update ConfigSub set AnyValue= '1' WHERE ConfigMastId = '#CM761' and ConfigCode='5'"
-                Else
-                    cmd1.CommandText = " update ConfigSub set AnyValue= '0' WHERE ConfigMastId = '#CM761' and ConfigCode='5'"
-                End If
-                cmd1.ExecuteNonQuery()
-                'Update DB Names in configsub with #CM761
-                For Each sDBName As String In bc.Databases
-                    strDBNames = strDBNames & "," & sDBName
-                Next
-                If strDBNames <> "" Then strDBNames = strDBNames.Substring(1)
-                strDBNames = strDBNames.Replace("[", "")
-                strDBNames = strDBNames.Replace("]", "")
-                cmd1.CommandText = " update ConfigSub set AnyValue= @dbNames WHERE ConfigMastId = '#CM761' and ConfigCode='6'"
-                cmd1.Parameters.AddWithValue("@dbNames", strDBNames)
-                cmd1.ExecuteNonQuery()
+            Dim sqlConnection1 As SqlConnection = New SqlConnection(conString)
+            sqlConnection1.Open()
+            Dim cmd1 As SqlCommand = New SqlCommand
+            cmd1.Connection = sqlConnection1
+            'Update Folder in configsub with #CM761
+            cmd1.CommandText = " update ConfigSub set AnyValue= @folder WHERE ConfigMastId = '#CM761' and ConfigCode='1'"
+            cmd1.Parameters.AddWithValue("@folder", If(bc.Folder, String.Empty))
+            cmd1.ExecuteNonQuery()
+            'Update MirrorFolder in configsub with #CM761
+            cmd1.CommandText = " update ConfigSub set AnyValue= @mirrorFolder WHERE ConfigMastId = '#CM761' and ConfigCode='2'"
+            cmd1.Parameters.AddWithValue("@mirrorFolder", If(bc.MirrorFolder, String.Empty))
+            cmd1.ExecuteNonQuery()
+            'Update MirrorFolder1 in configsub with #CM761
+            cmd1.CommandText = " update ConfigSub set AnyValue= @mirrorFolder1 WHERE ConfigMastId = '#CM761' and ConfigCode='3'"
+            cmd1.Parameters.AddWithValue("@mirrorFolder1", If(bc.MirrorFolder1, String.Empty))
+            cmd1.ExecuteNonQuery()
+            'Update CompressBackup in configsub with #CM761
+            cmd1.CommandText = " update ConfigSub set AnyValue= '1' WHERE ConfigMastId = '#CM761' and ConfigCode='4'"
+            cmd1.ExecuteNonQuery()
+            'Update Verify  in configsub with #CM761
+            If bc.Verify Then
+                cmd1.CommandText = " update ConfigSub set AnyValue= '1' WHERE ConfigMastId = '#CM761' and ConfigCode='5'"
+            Else
+                cmd1.CommandText = " update ConfigSub set AnyValue= '0' WHERE ConfigMastId = '#CM761' and ConfigCode='5'"
+            End If
+            cmd1.ExecuteNonQuery()
+            'Update DB Names in configsub with #CM761
+            For Each sDBName As String In bc.Databases
+                strDBNames = strDBNames & "," & sDBName
+            Next
+            If strDBNames <> "" Then strDBNames = strDBNames.Substring(1)
+            strDBNames = strDBNames.Replace("[", "")
+            strDBNames = strDBNames.Replace("]", "")
+            cmd1.CommandText = " update ConfigSub set AnyValue= @dbNames WHERE ConfigMastId = '#CM761' and ConfigCode='6'"
+            cmd1.Parameters.AddWithValue("@dbNames", strDBNames)
+            cmd1.ExecuteNonQuery()
 
-                'Update DeleteType in configsub with #CM761
-                cmd1.CommandText = " update ConfigSub set AnyValue= '0' WHERE ConfigMastId = '#CM761' and ConfigCode='7'"
-                cmd1.ExecuteNonQuery()
+            'Update DeleteType in configsub with #CM761
+            cmd1.CommandText = " update ConfigSub set AnyValue= '0' WHERE ConfigMastId = '#CM761' and ConfigCode='7'"
+            cmd1.ExecuteNonQuery()
 
-                'Update DeleteAfter in configsub with #CM761(OlderThan)
-                cmd1.CommandText = " update ConfigSub set AnyValue= '" & bc.DeleteAfter.ToString & "' WHERE ConfigMastId = '#CM761' and ConfigCode='8'"
-                cmd1.ExecuteNonQuery()
-            End Using
+            'Update DeleteAfter in configsub with #CM761(OlderThan)
+            cmd1.CommandText = " update ConfigSub set AnyValue= '" & bc.DeleteAfter.ToString & "' WHERE ConfigMastId = '#CM761' and ConfigCode='8'"
+            cmd1.ExecuteNonQuery()
         Catch ex As Exception
             MessageBox.Show(ex.ToString)
         End Try
