@@ -506,6 +506,7 @@ Module Utilities
                         End Using
                     End Using
                 End If
+                response.Close()
             End If
         End If
 
