@@ -380,7 +380,8 @@ Partial Public Class FormMain
             Me.TextBoxFolder.Text = bkConfig.Folder
             Me.TextBoxMirrorFolder.Text = bkConfig.MirrorFolder
             Me.TextBoxMirrorFolder1.Text = bkConfig.MirrorFolder1
-            Me.NumericUpDownDay.Value = bkConfig.DeleteAfter
+            ' Settings that could not be read give a count below the box's minimum.
+            Me.NumericUpDownDay.Value = Math.Max(bkConfig.DeleteAfter, Me.NumericUpDownDay.Minimum)
             Me.RadioButtonBackupDays.Checked = True
             If bkConfig.CompressBackup Then Me.chkZipCompress.Checked = True Else Me.chkZipCompress.Checked = False
         End If

@@ -37,7 +37,9 @@ Public Class CommandLineTests
         Env.Start(driver, args.Where(Function(a) Not a.StartsWith("db:")).ToArray)
         args(4) = "pwd:wrong"
         Env.Start(driver, args)
-        Assert.Equal({"Disconnect 0", "Disconnect 0", "Connect 0"}, states)
+        ' A database without the program's tables gives no settings.
+        Env.Start(driver, Env.Manual("-MANUAL", database))
+        Assert.Equal({"Disconnect 0", "Disconnect 0", "Connect 0", "Disconnect 1"}, states)
         Assert.Contains("Login failed for user 'sa'", driver.Shown())
     End Sub
 
