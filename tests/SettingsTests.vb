@@ -39,4 +39,11 @@ Public Class SettingsTests
         Assert.True(loaded.EnableSSL)
         Assert.Null(New XmlHelper("OTHERKEY").LoadEncrypted(file, False).SmtpHost)
     End Sub
+
+    <Fact>
+    Public Sub EncryptedStringDecryptsToTheOriginal()
+        Dim encrypted As String = Protection.DataTransfer.EncryptString("mail.example.org", "EVVAZO")
+        Assert.NotEqual("mail.example.org", encrypted)
+        Assert.Equal("mail.example.org", Protection.DataTransfer.DecryptString(encrypted, "EVVAZO"))
+    End Sub
 End Class

@@ -67,7 +67,7 @@ Public Class DataTransfer
         Dim myEncoding As New ASCIIEncoding()
         Try
             Dim myByte() As Byte = Crypto.Encrypt(EncryptionKey, myEncoding.GetBytes(InputString))
-            EncodedString = myEncoding.GetString(myByte, 0, myByte.Length)
+            EncodedString = Convert.ToBase64String(myByte)
         Catch e As Exception
             Throw
         End Try
@@ -78,7 +78,7 @@ Public Class DataTransfer
         Dim DecodedString As String
         Dim myEncoding As New ASCIIEncoding()
         Try
-            Dim myByte() As Byte = Crypto.Decrypt(EncryptionKey, myEncoding.GetBytes(InputString))
+            Dim myByte() As Byte = Crypto.Decrypt(EncryptionKey, Convert.FromBase64String(InputString))
             DecodedString = myEncoding.GetString(myByte, 0, myByte.Length)
         Catch e As Exception
             Throw
