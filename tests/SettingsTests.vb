@@ -4,7 +4,7 @@ Public Class SettingsTests
     Public Sub BackupConfigReadsBackOnlyWithItsKey()
         Dim env As New Env
         Dim file As String = Path.Combine(env.Root, "full.dat")
-        Dim config As New BackupConfig With {.Folder = "/b/Schedule/Full", .MirrorFolder = "/m/Full", .MirrorFolder1 = "/n/Full"}
+        Dim config As New BackupConfig With {.Folder = "/b/Schedule/Full", .MirrorFolder = "/m/Full", .MirrorFolder1 = "/n/März/Full"}
         config.Databases.Add("[one]")
         config.Databases.Add("[two]")
         Dim helper As New XmlHelper("EVVAZO")
@@ -13,7 +13,7 @@ Public Class SettingsTests
         Dim loaded As BackupConfig = helper.Load(file)
         Assert.Equal("/b/Schedule/Full", loaded.Folder)
         Assert.Equal("/m/Full", loaded.MirrorFolder)
-        Assert.Equal("/n/Full", loaded.MirrorFolder1)
+        Assert.Equal("/n/März/Full", loaded.MirrorFolder1)
         Assert.Equal(New String() {"[one]", "[two]"}, loaded.Databases.ToArray)
 
         Dim other As BackupConfig = New XmlHelper("OTHERKEY").Load(file)

@@ -9,20 +9,19 @@ Namespace Protection
 ''' </summary>
 Public Class DataTransfer
     ''' <summary>
-    ''' Reads Filename1 as text, encrypts its ASCII bytes with EncryptionKey and writes the result
+    ''' Reads Filename1 as text, encrypts its UTF-8 bytes with EncryptionKey and writes the result
     ''' to Filename2, which is created or overwritten.
     ''' </summary>
     Public Shared Function EncryptFile(ByVal Filename1 As String, ByVal Filename2 As String, ByVal EncryptionKey As String) As Boolean
         Dim Status As Boolean = False
         Dim myData As String = ""
-        Dim myEncoding As New ASCIIEncoding()
+        Dim myEncoding As New UTF8Encoding()
         Try
             ' A missing source file gives False rather than an exception.
             If File.Exists(Filename1) = False Then
                 Return False
             End If
             Dim myReader As StreamReader = New StreamReader(Filename1)
-            ' ASCIIEncoding turns any character above 127 into "?" before encryption.
             myData = myReader.ReadToEnd()
             myReader.Close()
             Dim myByte() As Byte = Crypto.Encrypt(EncryptionKey, myEncoding.GetBytes(myData))
@@ -44,7 +43,7 @@ Public Class DataTransfer
     ''' </summary>
     Public Shared Function EncryptStringToFile(ByVal Filename As String, ByVal FileContents As String, ByVal EncryptionKey As String) As Boolean
         Dim Status As Boolean = False
-        Dim myEncoding As New ASCIIEncoding()
+        Dim myEncoding As New UTF8Encoding()
         Try
             If File.Exists(Filename) = True Then
                 File.Delete(Filename)
@@ -64,7 +63,7 @@ Public Class DataTransfer
 
     Public Shared Function EncryptString(ByVal InputString As String, ByVal EncryptionKey As String) As String
         Dim EncodedString As String
-        Dim myEncoding As New ASCIIEncoding()
+        Dim myEncoding As New UTF8Encoding()
         Try
             Dim myByte() As Byte = Crypto.Encrypt(EncryptionKey, myEncoding.GetBytes(InputString))
             EncodedString = Convert.ToBase64String(myByte)
@@ -76,7 +75,7 @@ Public Class DataTransfer
 
     Public Shared Function DecryptString(ByVal InputString As String, ByVal EncryptionKey As String) As String
         Dim DecodedString As String
-        Dim myEncoding As New ASCIIEncoding()
+        Dim myEncoding As New UTF8Encoding()
         Try
             Dim myByte() As Byte = Crypto.Decrypt(EncryptionKey, Convert.FromBase64String(InputString))
             DecodedString = myEncoding.GetString(myByte, 0, myByte.Length)
@@ -92,7 +91,7 @@ Public Class DataTransfer
     ''' </summary>
     Public Shared Function DecryptFile(ByVal Filename1 As String, ByVal Filename2 As String, ByVal EncryptionKey As String) As Boolean
         Dim Status As Boolean = False
-        Dim myEncoding As New ASCIIEncoding()
+        Dim myEncoding As New UTF8Encoding()
         Try
             If File.Exists(Filename1) = False Then
                 Return False
@@ -114,7 +113,7 @@ Public Class DataTransfer
 
     Public Shared Function DecryptFileReturnString(ByVal Filename1 As String, ByVal EncryptionKey As String) As String
         Dim DecodedFile As String = ""
-        Dim myEncoding As New ASCIIEncoding()
+        Dim myEncoding As New UTF8Encoding()
         Try
             ' A missing file returns an empty string rather than raising an error.
             If File.Exists(Filename1) = False Then
