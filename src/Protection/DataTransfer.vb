@@ -120,11 +120,12 @@ Public Class DataTransfer
             If File.Exists(Filename1) = False Then
                 Return DecodedFile
             End If
-            Dim myStream As FileStream = New FileStream(Filename1, FileMode.Open)
-            Dim myReader As BinaryReader = New BinaryReader(myStream)
-            Dim myData() As Byte = Crypto.Decrypt(EncryptionKey, myReader.ReadBytes(myStream.Length))
-            myReader.Close()
-            myStream.Close()
+            Dim myData() As Byte
+            Using myStream As FileStream = New FileStream(Filename1, FileMode.Open)
+                Dim myReader As BinaryReader = New BinaryReader(myStream)
+                myData = Crypto.Decrypt(EncryptionKey, myReader.ReadBytes(myStream.Length))
+                myReader.Close()
+            End Using
             DecodedFile = myEncoding.GetString(myData, 0, myData.Length)
         Catch e As Exception
             Throw
