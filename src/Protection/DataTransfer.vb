@@ -150,7 +150,7 @@ Public Class DataTransfer
             ' Files larger than Int32.MaxValue bytes (about 2 GB) throw OverflowException here.
             FileInfoSize = Convert.ToInt32(FileInfo.Length.ToString)
             ' The trimmed file name goes to the server as the myfile query parameter.
-            Url = Url & "?myfile=" & FileName.Trim()
+            Url = Url & "?myfile=" & Uri.EscapeDataString(FileName.Trim())
             Dim myFileStream As FileStream = New FileStream(FilePath & FileName, FileMode.Open)
             Dim mybinaryReader As BinaryReader = New BinaryReader(myFileStream)
             Dim myFileData() As Byte = mybinaryReader.ReadBytes(myFileStream.Length)
