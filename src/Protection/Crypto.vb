@@ -26,7 +26,7 @@ Public Class Crypto
         Private Const CryptDll As String = "Advapi32.dll"
         Private Const KernelDll As String = "Kernel32.dll"
         Public Const FORMAT_MESSAGE_FROM_SYSTEM As UInteger = 4096
-        <DllImport(CryptDll, EntryPoint:="CryptAcquireContext")> _
+        <DllImport(CryptDll, EntryPoint:="CryptAcquireContext", SetLastError:=True)> _
         Public Shared Function CryptAcquireContext(ByRef phProv As IntPtr, pszContainer As String, pszProvider As String, dwProvType As UInteger, dwFlags As UInteger) As Boolean
             ' Leave the block empty.
         End Function
@@ -34,23 +34,23 @@ Public Class Crypto
         Public Shared Function CryptReleaseContext(hProv As IntPtr, dwFlags As UInteger) As Boolean
             ' Leave the block empty.
         End Function
-        <DllImport(CryptDll, EntryPoint:="CryptDeriveKey")> _
+        <DllImport(CryptDll, EntryPoint:="CryptDeriveKey", SetLastError:=True)> _
         Public Shared Function CryptDeriveKey(hProv As IntPtr, Algid As UInteger, hBaseData As IntPtr, dwFlags As UInteger, ByRef phKey As IntPtr) As Boolean
             ' Leave the block empty.
         End Function
-        <DllImport(CryptDll, EntryPoint:="CryptCreateHash")> _
+        <DllImport(CryptDll, EntryPoint:="CryptCreateHash", SetLastError:=True)> _
         Public Shared Function CryptCreateHash(hProv As IntPtr, Algid As UInteger, hKey As IntPtr, dwFlags As UInteger, ByRef phHash As IntPtr) As Boolean
             ' Leave the block empty.
         End Function
-        <DllImport(CryptDll, EntryPoint:="CryptHashData")> _
+        <DllImport(CryptDll, EntryPoint:="CryptHashData", SetLastError:=True)> _
         Public Shared Function CryptHashData(hHash As IntPtr, pbData As Byte(), dwDataLen As UInteger, dwFlags As UInteger) As Boolean
             ' Leave the block empty.
         End Function
-        <DllImport(CryptDll, EntryPoint:="CryptEncrypt")> _
+        <DllImport(CryptDll, EntryPoint:="CryptEncrypt", SetLastError:=True)> _
         Public Shared Function CryptEncrypt(hKey As IntPtr, hHash As IntPtr, [Final] As Boolean, dwFlags As UInteger, pbData As Byte(), ByRef pdwDataLen As UInteger, dwBufLen As UInteger) As Boolean
             ' Leave the block empty.
         End Function
-        <DllImport(CryptDll, EntryPoint:="CryptDecrypt")> _
+        <DllImport(CryptDll, EntryPoint:="CryptDecrypt", SetLastError:=True)> _
         Public Shared Function CryptDecrypt(hKey As IntPtr, hHash As IntPtr, [Final] As Boolean, dwFlags As UInteger, pbData As Byte(), ByRef pdwDataLen As UInteger) As Boolean
             ' Leave the block empty.
         End Function
@@ -167,7 +167,7 @@ Public Class Crypto
         Return hKey
     End Function
     Private Shared Sub Failed(command As [String])
-        Dim lastError As UInteger = WinApi.GetLastError()
+        Dim lastError As UInteger = CUInt(Marshal.GetLastWin32Error() And &HFFFFFFFFL)
         Dim buf As New StringBuilder(500)
         Try
             WinApi.FormatMessage(WinApi.FORMAT_MESSAGE_FROM_SYSTEM, Nothing, lastError, 0, buf, CType(buf.Capacity, UInteger), Nothing)
