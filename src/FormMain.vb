@@ -140,7 +140,7 @@ Partial Public Class FormMain
                         End If
                     End If
 
-                    If String.IsNullOrEmpty(backupCnf.Folder) Or Not My.Computer.FileSystem.DirectoryExists(backupLogFolder) Then
+                    If String.IsNullOrEmpty(backupCnf.Folder) Or Not My.Computer.FileSystem.DirectoryExists(backupCnf.Folder) Then
                         backupCnf.Folder = Utilities.getDefaultBackupPath("Schedule", server.ToString)
                     End If
                     backupDB.Devices.AddDevice(CheckPath(backupCnf.Folder) & "\" & bdiDbFile, DeviceType.File)
