@@ -46,13 +46,13 @@ Partial Public Class FormMain
                 If Not frmConnection.UserCancelled Then
                     Me.TextBoxSourceServer.Text = frmConnection.TextBoxServer.Text
                     ' Scheduled settings are kept only for a local instance, written with a ".\"
-                    ' prefix. The server text is rewritten to ".\" plus the part after the first
-                    ' backslash, so "HOST\SQL01" becomes ".\SQL01". It returns without connecting
-                    ' whichever button is pressed.
+                    ' prefix. The server text is rewritten to ".\" plus the part after the last
+                    ' backslash, so "HOST\SQL01" becomes ".\SQL01" and "HOST" becomes ".\HOST". It
+                    ' returns without connecting whichever button is pressed.
                     If Not _isManual And Not TextBoxSourceServer.Text.ToLower.StartsWith(".\") Then
                         MessageBox.Show("Schedule settings allowed only in Server..", Me.Text, MessageBoxButtons.OKCancel, MessageBoxIcon.Information)
                         Dim splstr() As String = TextBoxSourceServer.Text.Split("\"c)
-                        TextBoxSourceServer.Text = ".\" + splstr(1)
+                        TextBoxSourceServer.Text = ".\" + splstr(splstr.Length - 1)
                         Return
                     End If
                     objSqlConnection.LoginSecure = frmConnection.CheckBox1.Checked

@@ -43,6 +43,13 @@ Public Class WindowTests
                                        listed = main.CheckedListBoxDataBases.Items.Cast(Of Object).Select(Function(d) d.ToString).ToArray
                                        main.ButtonSourceConnect.PerformClick()
                                        Assert.Equal(0, main.CheckedListBoxDataBases.Items.Count)
+                                       ' Schedule mode takes a local instance only: a server without an instance becomes one.
+                                       driver.OnForm(Of LoginForm)(Sub(login)
+                                                                       login.TextBoxServer.Text = "localhost"
+                                                                       login.OK.PerformClick()
+                                                                   End Sub)
+                                       main.radioSchedule.Checked = True
+                                       Assert.Equal(".\localhost", main.TextBoxSourceServer.Text)
                                        main.Close()
                                    End Sub)
         Env.Start(driver)
