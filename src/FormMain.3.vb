@@ -76,11 +76,10 @@ Partial Public Class FormMain
                     End If
                     TextBoxMirrorFolder.Text = _mirrorFolder
                     TextBoxMirrorFolder1.Text = _mirrorFolder1
-                    ' With SQL authentication the instance is taken again from the dialog. With
-                    ' Windows authentication the connection keeps the instance read from
-                    ' TextBoxSourceServer before the dialog opened.
+                    ' The instance is taken again from the dialog, and with SQL authentication the
+                    ' login and password as well.
+                    objSqlConnection.ServerInstance = frmConnection.TextBoxServer.Text
                     If Not frmConnection.CheckBox1.Checked Then
-                        objSqlConnection.ServerInstance = frmConnection.TextBoxServer.Text
                         objSqlConnection.Login = frmConnection.TextBoxUserName.Text
                         objSqlConnection.Password = frmConnection.TextBoxPassword.Text
                     End If
