@@ -409,7 +409,8 @@ Partial Public Class FormMain
             End If
 
         Catch ex As Exception
-            Throw ex
+            ' This runs on a thread of its own, where an exception would end the program.
+            MessageBox.Show(ex.Message, "Backup")
         End Try
     End Sub
 
