@@ -571,7 +571,12 @@ Partial Public Class FormMain
         ' The argument is one "source;target" string because ParameterizedThreadStart takes a
         ' single Object. A path containing ';' would be split wrongly.
         Dim strFolderPaths() As String = copyFiles.ToString().Split(";")
-        Microsoft.VisualBasic.FileIO.FileSystem.CopyFile(strFolderPaths(0), strFolderPaths(1), Microsoft.VisualBasic.FileIO.UIOption.AllDialogs, Microsoft.VisualBasic.FileIO.UICancelOption.ThrowException)
+        Try
+            Microsoft.VisualBasic.FileIO.FileSystem.CopyFile(strFolderPaths(0), strFolderPaths(1), Microsoft.VisualBasic.FileIO.UIOption.AllDialogs, Microsoft.VisualBasic.FileIO.UICancelOption.ThrowException)
+        Catch ex As Exception
+            ' This runs on a thread of its own, where an exception would end the program.
+            MessageBox.Show(ex.Message, "Backup")
+        End Try
     End Sub
 
 #Region "Backup Application"
