@@ -546,13 +546,16 @@ Partial Public Class FormMain
     'Overloaded function to support the schedule backup
     Private Sub compressBackupFile(ByVal strSrcFile As String, ByVal trgtFile As String)
         Try
-            Dim AppPath As String = Application.StartupPath + "\7za"
+            Dim AppPath As String = Application.StartupPath
             ' Runs through cmd /C. -bd turns off the progress indicator and -mx=1 picks the
             ' fastest compression level. 7za appends .7z because the target has no extension. A
-            ' 7za failure does not raise here; callers only see that the .7z is missing.
-            Dim Args As String = "/C " & AppPath & " a -bd -mx=1 -pARCHIVE_PASSWORD """ & trgtFile & """ """ & strSrcFile & """"
+            ' 7za failure does not raise here; callers only see that the .7z is missing. 7za is
+            ' named alone and found in the working directory, the program's folder, whose path
+            ' may hold spaces.
+            Dim Args As String = "/C 7za a -bd -mx=1 -pARCHIVE_PASSWORD """ & trgtFile & """ """ & strSrcFile & """"
             Dim ps As New Process
             ps.StartInfo.FileName = "CMD.exe"
+            ps.StartInfo.WorkingDirectory = AppPath
             ps.StartInfo.Arguments = Args
             ps.StartInfo.UseShellExecute = False
             ps.StartInfo.CreateNoWindow = True
