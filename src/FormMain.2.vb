@@ -295,9 +295,9 @@ Partial Public Class FormMain
                         End If
                     Catch ex As Exception
                         If TypeOf ex Is System.OperationCanceledException Then
-                            logText += "Cancelled mirroring the backup file for Manual" & backupType & " backup of Database " & databases(x) & " by user/system request, Error: " & ex.InnerException.Message.ToString() & " @" & DateTime.Now.ToString & vbCrLf
+                            logText += "Cancelled mirroring the backup file for Manual" & backupType & " backup of Database " & databases(x) & " by user/system request, Error: " & If(ex.InnerException, ex).Message.ToString() & " @" & DateTime.Now.ToString & vbCrLf
                         Else
-                            logText += "Error while mirroring the backup file for Manual" & backupType & " backup of Database " & databases(x) & ", Error: " & ex.InnerException.Message.ToString() & " @" & DateTime.Now.ToString & vbCrLf
+                            logText += "Error while mirroring the backup file for Manual" & backupType & " backup of Database " & databases(x) & ", Error: " & If(ex.InnerException, ex).Message.ToString() & " @" & DateTime.Now.ToString & vbCrLf
                         End If
                         ButtonShrink.Enabled = True
                     End Try
