@@ -19,9 +19,19 @@ Public Class RulesTests
         Dim oldMirror As String = OldFile(mirror, "Sales-2026-11-01-02-00-00-FULL-Sch.bak", 10)
         Dim recent As String = OldFile(folder, "Sales-2026-12-14-02-00-00-FULL-Sch.bak", 2)
         Dim manual As String = OldFile(folder, "Sales-2026-11-01-02-00-CP-Full.bak", 10)
+        ' The transaction settings are cleaned up in the same run.
+        Dim tranFolder As String = env.Folder("Schedule/Tran")
+        Dim tranMirror As String = env.Folder("Mirror2/Tran")
+        Dim tranConfig As New BackupConfig With {.Folder = tranFolder, .MirrorFolder = env.Folder("Mirror1/Tran"), .MirrorFolder1 = tranMirror, .DeleteAfter = 5, .BackupDeleteType = BackupConfig.deleteTypes.Days, .BackupType = BackupConfig.BackupTypes.Transaction}
+        tranConfig.Databases.Add("[Sales]")
+        Call New XmlHelper("EVVAZO").Save(tranConfig, Path.Combine(env.Settings, "transaction.dat"))
+        Dim oldTran As String = OldFile(tranFolder, "Sales-2026-11-01-02-00-00-TRAN-Sch.bak", 10)
+        Dim oldTranMirror As String = OldFile(tranMirror, "Sales-2026-11-01-02-00-00-TRAN-Sch.bak", 10)
+        Dim recentTran As String() = {OldFile(tranFolder, "Sales-2026-12-13-02-00-00-TRAN-Sch.bak", 2), OldFile(tranFolder, "Sales-2026-12-14-02-00-00-TRAN-Sch.bak", 1)}
+        Dim otherDatabase As String = OldFile(tranConfig.MirrorFolder, "Sales2-2026-11-01-02-00-00-TRAN-Sch.bak", 10)
         Dim driver As New Driver
         driver.OnForm(Of FormMain)(Sub(main)
-                                       driver.WaitFor(Function() Not IO.File.Exists(oldMirror), 10)
+                                       driver.WaitFor(Function() Not IO.File.Exists(oldMirror) AndAlso Not IO.File.Exists(oldTranMirror), 10)
                                        main.Close()
                                    End Sub)
         Env.Start(driver)
@@ -29,6 +39,10 @@ Public Class RulesTests
         Assert.False(IO.File.Exists(oldMirror))
         Assert.True(IO.File.Exists(recent))
         Assert.True(IO.File.Exists(manual))
+        Assert.False(IO.File.Exists(oldTran))
+        Assert.False(IO.File.Exists(oldTranMirror))
+        Assert.True(recentTran.All(Function(f) IO.File.Exists(f)))
+        Assert.True(IO.File.Exists(otherDatabase))
     End Sub
 
     <Fact>
@@ -133,30 +147,6 @@ Public Class RulesTests
         Env.Start(driver)
         Assert.False(IO.File.Exists(oldest))
         Assert.True(other.All(Function(f) IO.File.Exists(f)))
-    End Sub
-
-    <Fact>
-    Public Sub DeleteOldTransactionBackupsByAgeRemovesOnlyLogBackupsPastTheDays()
-        Dim env As New Env
-        Dim folder As String = env.Folder("Schedule/Tran")
-        Dim mirror As String = env.Folder("Mirror2/Tran")
-        Dim config As New BackupConfig With {.Folder = folder, .MirrorFolder = env.Folder("Mirror1/Tran"), .MirrorFolder1 = mirror, .DeleteAfter = 5, .BackupDeleteType = BackupConfig.deleteTypes.Days, .BackupType = BackupConfig.BackupTypes.Transaction}
-        config.Databases.Add("[Sales]")
-        Call New XmlHelper("EVVAZO").Save(config, Path.Combine(env.Settings, "transaction.dat"))
-        Dim old As String = OldFile(folder, "Sales-2026-11-01-02-00-00-TRAN-Sch.bak", 10)
-        Dim oldMirror As String = OldFile(mirror, "Sales-2026-11-01-02-00-00-TRAN-Sch.bak", 10)
-        Dim recent As String() = {OldFile(folder, "Sales-2026-12-13-02-00-00-TRAN-Sch.bak", 2), OldFile(folder, "Sales-2026-12-14-02-00-00-TRAN-Sch.bak", 1)}
-        Dim otherDatabase As String = OldFile(config.MirrorFolder, "Sales2-2026-11-01-02-00-00-TRAN-Sch.bak", 10)
-        Dim driver As New Driver
-        driver.OnForm(Of FormMain)(Sub(main)
-                                       driver.WaitFor(Function() Not IO.File.Exists(oldMirror), 10)
-                                       main.Close()
-                                   End Sub)
-        Env.Start(driver)
-        Assert.False(IO.File.Exists(old))
-        Assert.False(IO.File.Exists(oldMirror))
-        Assert.True(recent.All(Function(f) IO.File.Exists(f)))
-        Assert.True(IO.File.Exists(otherDatabase))
     End Sub
 
     <Fact>
