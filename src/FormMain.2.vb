@@ -215,7 +215,7 @@ Partial Public Class FormMain
             Next
 
 
-            If mirrorBackupPath = "" Then
+            If mirrorBackupPath = "" AndAlso mirrorBackupPath1 = "" Then
                 ' skip copy
             Else
 
@@ -230,7 +230,7 @@ Partial Public Class FormMain
                             ' Mirror Directory Creation
                             createDirectory(mirrorBackupPath)
 
-                            If Not Directory.Exists(mirrorBackupPath) Then
+                            If mirrorBackupPath <> "" AndAlso Not Directory.Exists(mirrorBackupPath) Then
                                 mirrorBackupPath = System.Environment.GetFolderPath(Environment.SpecialFolder.Desktop) & "\\Backup\\Manual"
                                 createDirectory(mirrorBackupPath)
                             End If
@@ -259,7 +259,7 @@ Partial Public Class FormMain
                                     Dim showWarning As New Thread(AddressOf showMsg) ' Indent
                                     showWarning.Start(mirrorBackupPath + " is write Protected, Can not be copied !")
                                 End If
-                            Else
+                            ElseIf mirrorBackupPath <> "" Then
                                 logText += "Skipping mirroring as mirroring folder " & mirrorBackupPath & " could not be found." & vbCrLf
                             End If
 

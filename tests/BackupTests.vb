@@ -44,10 +44,13 @@ Public Class BackupTests
         Dim env As New Env
         Dim databases As String() = Enumerable.Range(0, 10).Select(Function(i) Env.NewDatabase(i = 9)).ToArray
         Dim folder As String = env.Folder("Backup/Manual")
+        ' Only the second mirror folder is set.
+        Dim mirror As String = env.Folder("Mirror2/Manual")
         Dim driver As New Driver
         driver.OnForm(Of FormMain)(Sub(main)
                                        main.TextBoxFolder.Text = folder
-                                       main.TextBoxMirrorFolder.Text = env.Folder("Mirror/Manual")
+                                       main.TextBoxMirrorFolder.Text = ""
+                                       main.TextBoxMirrorFolder1.Text = mirror
                                        main.chkZipCompress.Checked = True
                                        main.CheckBoxVerify.Checked = True
                                        main.buttonMBackup.PerformClick()
@@ -55,6 +58,7 @@ Public Class BackupTests
         Env.Start(driver, Env.Manual("-MANUAL", databases))
         Assert.Contains("Manual backup successfully done", driver.Shown())
         Assert.Equal(10, Directory.GetFiles(folder, "*-CP-Full.7z").Length)
+        Assert.True(driver.WaitFor(Function() Directory.GetFiles(mirror, "*-CP-Full.7z").Length = 10), driver.Shown())
     End Sub
 
     <Fact>
