@@ -42,6 +42,18 @@ Partial Public Class FormMain
                     backupStatus = "Transaction Log"
             End Select
 
+            ' The log files are named first, so that a failure while the settings load is logged.
+            backupLogFolder = Application.StartupPath & "\BackupLog"
+            If Not My.Computer.FileSystem.DirectoryExists(backupLogFolder) Then My.Computer.FileSystem.CreateDirectory(backupLogFolder)
+
+            If backupType = BackupConfig.BackupTypes.Full Then
+                currentLogFile = backupLogFolder & "\CURRENT_FULL_LOG_Schedule.log"
+                historyLogFilePath = backupLogFolder & "\HISTORY_FULL_LOG_Schedule.log"
+            Else
+                currentLogFile = backupLogFolder & "\CURRENT_TRAN_LOG_Schedule.log"
+                historyLogFilePath = backupLogFolder & "\HISTORY_TRAN_LOG_Schedule.log"
+            End If
+
             ' Full and transaction runs keep separate settings files, so each type can have its
             ' own folders and database list.
             Dim backupCnf = _xmlHelp.Load(logfile)
@@ -64,7 +76,6 @@ Partial Public Class FormMain
             ' "Sales-<stamp>-FULL-Sch.bak" or "Sales-<stamp>-TRAN-Sch.bak", so names only collide
             ' within the same second.
             Dim strtime As String = backupstart.Year & "-" & String.Format("{0:00}", backupstart.Month) & "-" & String.Format("{0:00}", backupstart.Day) & "-" & String.Format("{0:00}", backupstart.Hour) & "-" & String.Format("{0:00}", backupstart.Minute) & "-" & String.Format("{0:00}", backupstart.Second)
-            backupLogFolder = Application.StartupPath & "\BackupLog"
 
             'In case of Transaction log backup fullpath and mirrorlogfolder doesn't have "Tran" folder
             'Updating the Full folder with "Tran"
@@ -75,16 +86,6 @@ Partial Public Class FormMain
                 backupCnf.Folder = backupCnf.Folder.Replace("Full", "Tran")
                 backupCnf.MirrorFolder = backupCnf.MirrorFolder.Replace("Full", "Tran")
                 backupCnf.MirrorFolder1 = backupCnf.MirrorFolder1.Replace("Full", "Tran")
-            End If
-
-            If Not My.Computer.FileSystem.DirectoryExists(backupLogFolder) Then My.Computer.FileSystem.CreateDirectory(backupLogFolder)
-
-            If backupType = BackupConfig.BackupTypes.Full Then
-                currentLogFile = backupLogFolder & "\CURRENT_FULL_LOG_Schedule.log"
-                historyLogFilePath = backupLogFolder & "\HISTORY_FULL_LOG_Schedule.log"
-            Else
-                currentLogFile = backupLogFolder & "\CURRENT_TRAN_LOG_Schedule.log"
-                historyLogFilePath = backupLogFolder & "\HISTORY_TRAN_LOG_Schedule.log"
             End If
 
             ' A read-only current log is kept. Otherwise the file is removed here and rewritten

@@ -64,6 +64,11 @@ Public Class ScheduleTests
         Dim folder As String = env.Folder("Backup/Schedule/Full")
         Dim mirror As String = env.Folder("Mirror/Schedule/Full")
         Dim tranFolder As String = env.Folder("Backup/Schedule/Tran")
+        ' Before any settings are saved the run fails, and its log says so.
+        Dim history As String = Path.Combine(Application.StartupPath, "BackupLog", "HISTORY_TRAN_LOG_Schedule.log")
+        IO.File.Delete(history)
+        Env.Start(New Driver, "-TRAN")
+        Assert.Contains("Unknown error", IO.File.ReadAllText(history))
         SaveScheduleInWindow(database, folder, mirror)
         Env.Sql("master", "BACKUP DATABASE [" & database & "] TO DISK = N'" & env.Folder("first") & "/full.bak'")
         Env.Sql(database, "UPDATE ConfigMast SET NumValue = 1 WHERE ConfigMastID = '#CM673'" & vbLf & "GO" & vbLf &
