@@ -71,7 +71,7 @@ Partial Public Class FormMain
 
             ' Later code swaps the database by replacing "Master" in this string. Every "Master"
             ' in the server, login or password text would be swapped too.
-            connstr = " Server=" & backupCnf.SourceServer & "; UID=" & backupCnf.SourceLogin & "; PWD=" & backupCnf.SourcePassword & " ; database=Master; "
+            connstr = " Server=" & backupCnf.SourceServer & If(backupCnf.SourceLoginSecure, "; Integrated Security=True", "; UID=" & backupCnf.SourceLogin & "; PWD=" & backupCnf.SourcePassword) & " ; database=Master; "
             ' Fixed-width stamp, 24-hour: year-MM-dd-HH-mm-ss. Backup files are named e.g.
             ' "Sales-<stamp>-FULL-Sch.bak" or "Sales-<stamp>-TRAN-Sch.bak", so names only collide
             ' within the same second.
