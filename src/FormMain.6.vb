@@ -499,9 +499,7 @@ Partial Public Class FormMain
     End Sub
 
     Private Function getDatabaseSizeByDB(ByVal dbName As String) As DataSet
-        ' The connection string always uses the stored SQL login and password, even when
-        ' integrated security was chosen.
-        Return Utilities.getDatabaseSizeByDB("Server =" + Me.TextBoxSourceServer.Text + "; UID=" & _sourceLogin & "; PWD=" & _sourcePassword & "; database =" & dbName, dbName)
+        Return Utilities.getDatabaseSizeByDB("Server =" + Me.TextBoxSourceServer.Text + If(_sourceLoginSecure, "; Integrated Security=True", "; UID=" & _sourceLogin & "; PWD=" & _sourcePassword) & "; database =" & dbName, dbName)
     End Function
 
 
