@@ -86,7 +86,7 @@ Partial Public Class FormMain
                 Dim MDFFileName As String = ""
                 Dim connString As String = ""
 
-                connString = " Server=" + TextBoxSourceServer.Text + "; UID=" + _sourceLogin + "; PWD=" + _sourcePassword + " ; database=Master; "
+                connString = " Server=" + TextBoxSourceServer.Text + If(_sourceLoginSecure, "; Integrated Security=True", "; UID=" + _sourceLogin + "; PWD=" + _sourcePassword) + " ; database=Master; "
 
                 Dim sqlConnection1 As New SqlConnection(connString)
                 Dim cmd As New SqlCommand
@@ -362,7 +362,7 @@ Partial Public Class FormMain
 
                 db = db.Substring(1, db.Length - 2)
 
-                Dim connString As String = " Server=" + TextBoxSourceServer.Text + "; UID=" + _sourceLogin + "; PWD=" + _sourcePassword + " ; database=Master; "
+                Dim connString As String = " Server=" + TextBoxSourceServer.Text + If(_sourceLoginSecure, "; Integrated Security=True", "; UID=" + _sourceLogin + "; PWD=" + _sourcePassword) + " ; database=Master; "
 
                 Dim connection As SqlConnection = _
                  New SqlConnection(connString)
@@ -468,7 +468,7 @@ Partial Public Class FormMain
             Try
                 db = db.Substring(1, db.Length - 2)
 
-                Dim connString As String = " Server=" + TextBoxSourceServer.Text + "; UID=" + _sourceLogin + "; PWD=" + _sourcePassword + " ; database=Master; "
+                Dim connString As String = " Server=" + TextBoxSourceServer.Text + If(_sourceLoginSecure, "; Integrated Security=True", "; UID=" + _sourceLogin + "; PWD=" + _sourcePassword) + " ; database=Master; "
 
                 Dim conn As SqlConnection = _
                  New SqlConnection(connString)
