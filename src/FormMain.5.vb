@@ -629,7 +629,7 @@ Partial Public Class FormMain
             Dim SB As New StringBuilder
 
             'data to write
-            SB.AppendLine(folder + "\7za.exe x Smart.7z ")
+            SB.AppendLine("""" + folder + "\7za.exe"" x Smart.7z ")
             SB.AppendLine("exit")
 
             'clear the content
@@ -647,33 +647,33 @@ Partial Public Class FormMain
             'data to write
             'Check whether the Smart folder is available in the said location
             If System.IO.Directory.Exists(smartFilesDir) Then
-                SB.AppendLine(zip7LocPath + "u " + folder + "\smart " + smartFilesDir + " -w -bd")
+                SB.AppendLine("""" + zip7LocPath.TrimEnd() + """ u """ + folder + "\smart"" """ + smartFilesDir + """ -w -bd")
             End If
 
             If System.IO.File.Exists(zip7LocPath) Then
-                SB.AppendLine("copy " + zip7LocPath + folder)
+                SB.AppendLine("copy """ + zip7LocPath.TrimEnd() + """ """ + folder + """")
             End If
 
             If System.IO.File.Exists(xtractappLoc) Then
-                SB.AppendLine("copy " + xtractappLoc + folder)
+                SB.AppendLine("copy """ + xtractappLoc.TrimEnd() + """ """ + folder + """")
             End If
 
             If Not String.IsNullOrEmpty(mirrorFolder) Then
                 If Not System.IO.Directory.Exists(mirrorFolder) Then
                     My.Computer.FileSystem.CreateDirectory(mirrorFolder)
                 End If
-                SB.AppendLine("copy " + folder + "\Smart.7z " + mirrorFolder)
-                SB.AppendLine("copy " + folder + "\7za.exe " + mirrorFolder)
-                SB.AppendLine("copy " + folder + "\ExtractSmart.bat " + mirrorFolder)
+                SB.AppendLine("copy """ + folder + "\Smart.7z"" """ + mirrorFolder + """")
+                SB.AppendLine("copy """ + folder + "\7za.exe"" """ + mirrorFolder + """")
+                SB.AppendLine("copy """ + folder + "\ExtractSmart.bat"" """ + mirrorFolder + """")
             End If
 
             If Not String.IsNullOrEmpty(mirrorFolder1) Then
                 If Not System.IO.Directory.Exists(mirrorFolder1) Then
                     My.Computer.FileSystem.CreateDirectory(mirrorFolder1)
                 End If
-                SB.AppendLine("copy " + folder + "\Smart.7z " + mirrorFolder1)
-                SB.AppendLine("copy " + folder + "\7za.exe " + mirrorFolder1)
-                SB.AppendLine("copy " + folder + "\ExtractSmart.bat " + mirrorFolder1)
+                SB.AppendLine("copy """ + folder + "\Smart.7z"" """ + mirrorFolder1 + """")
+                SB.AppendLine("copy """ + folder + "\7za.exe"" """ + mirrorFolder1 + """")
+                SB.AppendLine("copy """ + folder + "\ExtractSmart.bat"" """ + mirrorFolder1 + """")
             End If
 
             SB.AppendLine("Exit")

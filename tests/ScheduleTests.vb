@@ -10,7 +10,7 @@ Public Class ScheduleTests
         Dim env As New Env
         Dim database As String = Env.NewDatabase(True)
         Dim folder As String = env.Folder("Backup/Schedule/Full")
-        Dim mirror As String = env.Folder("Mirror/Schedule/Full")
+        Dim mirror As String = env.Folder("Mirror Copies/Schedule/Full")
         SaveScheduleInWindow(database, folder, mirror)
         Dim smtp = Env.StartSmtp()
         Env.Sql(database, "UPDATE ConfigMast SET NumValue = 1 WHERE ConfigMastID = '#CM661'" & vbLf & "GO" & vbLf & "UPDATE ConfigSub SET AnyValue = '" & smtp.Configuration.Port & "' WHERE ConfigMastId = '#CM661' AND ConfigCode = 'PORT'")
@@ -31,6 +31,10 @@ Public Class ScheduleTests
         Assert.Contains("Full backup Database [" & database & "]", log)
         Assert.Contains("Full Backup completed successfully", log)
         Assert.Equal(1, smtp.ReceivedEmailCount)
+        ' The batch file that copies the application takes the mirror folder, with its space, as one argument.
+        Dim copyLine As String = IO.File.ReadAllLines(Path.Combine(Application.StartupPath, "CompressSmart.bat")).First(Function(l) l.Contains("Smart.7z") AndAlso l.Contains(mirror))
+        Dim arguments = Text.RegularExpressions.Regex.Matches(copyLine, """[^""]*""|\S+").Cast(Of Text.RegularExpressions.Match).Select(Function(m) m.Value.Trim(""""c)).ToArray
+        Assert.Equal({"copy", folder & "\AppBkup\Smart.7z", mirror & "\AppBkup"}, arguments)
     End Sub
 
     <Fact>
