@@ -658,7 +658,7 @@ Partial Public Class FormMain
                 SB.AppendLine("copy """ + xtractappLoc.TrimEnd() + """ """ + folder + """")
             End If
 
-            If Not String.IsNullOrEmpty(mirrorFolder) Then
+            If Not String.IsNullOrEmpty(strFolderPaths(1)) Then
                 If Not System.IO.Directory.Exists(mirrorFolder) Then
                     My.Computer.FileSystem.CreateDirectory(mirrorFolder)
                 End If
@@ -667,7 +667,7 @@ Partial Public Class FormMain
                 SB.AppendLine("copy """ + folder + "\ExtractSmart.bat"" """ + mirrorFolder + """")
             End If
 
-            If Not String.IsNullOrEmpty(mirrorFolder1) Then
+            If Not String.IsNullOrEmpty(strFolderPaths(2)) Then
                 If Not System.IO.Directory.Exists(mirrorFolder1) Then
                     My.Computer.FileSystem.CreateDirectory(mirrorFolder1)
                 End If

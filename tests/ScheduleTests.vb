@@ -31,10 +31,10 @@ Public Class ScheduleTests
         Assert.Contains("Full backup Database [" & database & "]", log)
         Assert.Contains("Full Backup completed successfully", log)
         Assert.Equal(1, smtp.ReceivedEmailCount)
-        ' The batch file that copies the application takes the mirror folder, with its space, as one argument.
-        Dim copyLine As String = IO.File.ReadAllLines(Path.Combine(Application.StartupPath, "CompressSmart.bat")).First(Function(l) l.Contains("Smart.7z") AndAlso l.Contains(mirror))
-        Dim arguments = Text.RegularExpressions.Regex.Matches(copyLine, """[^""]*""|\S+").Cast(Of Text.RegularExpressions.Match).Select(Function(m) m.Value.Trim(""""c)).ToArray
-        Assert.Equal({"copy", folder & "\AppBkup\Smart.7z", mirror & "\AppBkup"}, arguments)
+        ' The batch file that copies the application takes each folder, with its spaces, as one
+        ' argument, and copies into no folder where the second mirror folder is not set.
+        Dim targets = IO.File.ReadAllLines(Path.Combine(Application.StartupPath, "CompressSmart.bat")).Where(Function(l) l.StartsWith("copy ")).Select(Function(l) Text.RegularExpressions.Regex.Matches(l, """[^""]*""|\S+").Cast(Of Text.RegularExpressions.Match).Last.Value.Trim(""""c))
+        Assert.Equal({folder & "\AppBkup", mirror & "\AppBkup"}, targets.Distinct)
     End Sub
 
     <Fact>
