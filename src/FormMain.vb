@@ -252,10 +252,10 @@ Partial Public Class FormMain
             For Each bdiDbFilecopyToMirror As String In bakfiles
                 Try
                     If IO.File.Exists(CheckPath(backupCnf.Folder) & "\" & bdiDbFilecopyToMirror) Then
+                        sevenZbdiDbFilecopyToMirror = bdiDbFilecopyToMirror.Substring(0, bdiDbFilecopyToMirror.Length - 4) & ".7z"
                         If backupCnf.MirrorFolder <> "" Then
                             createDirectory(backupCnf.MirrorFolder)
                             If System.IO.Directory.Exists(backupCnf.MirrorFolder) Then
-                                sevenZbdiDbFilecopyToMirror = bdiDbFilecopyToMirror.Substring(0, bdiDbFilecopyToMirror.Length - 4) & ".7z"
                                 If IO.File.Exists(CheckPath(backupCnf.Folder) & "\" & sevenZbdiDbFilecopyToMirror) Then
                                     IO.File.Copy(CheckPath(backupCnf.Folder) & "\" & sevenZbdiDbFilecopyToMirror, CheckPath(backupCnf.MirrorFolder) & "\" & sevenZbdiDbFilecopyToMirror, False)
                                     backupLogText = backupLogText & "Mirroring first backup file for " & backupStatus & " backup of Database " & bdiDbFilecopyToMirror & " copied to " & backupCnf.MirrorFolder & " completed @ " & Date.Now.ToString & vbNewLine
