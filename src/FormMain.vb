@@ -202,11 +202,13 @@ Partial Public Class FormMain
                         Application.DoEvents()
 
                         If Not restoreDB.SqlVerify(server) Then
+                            noErrorflag = False
                             backupLogText = backupLogText & "Verification failed " & backupStatus & " backup of Database " & database_field.ToString() & " from device " & restoreDB.Devices(0).Name & " @" & Date.Now.ToString & vbNewLine
                         Else
                             backupLogText = backupLogText & "Verifying " & backupStatus & " backup of Database " & database_field.ToString & " from " & restoreDB.Devices(0).Name & " completed @" & Date.Now.ToString & vbNewLine
                         End If
                     Catch ex As Exception
+                        noErrorflag = False
                         backupLogText = backupLogText & "Verification failed for " & backupStatus & " backup of Database " & database_field.ToString() & "Error: " & If(ex.InnerException, ex).Message.ToString & " @" & Date.Now.ToString & vbNewLine
                     End Try
                 End If
