@@ -403,6 +403,8 @@ Partial Public Class FormMain
                 notifyIcon.BalloonTipText = "Backup file could not copy to mirror folder(s)"
                 notifyIcon.Icon = System.Drawing.SystemIcons.Application
                 notifyIcon.ShowBalloonTip(6000)
+                ' The icon stays for the time the balloon is shown.
+                Threading.Thread.Sleep(6000)
                 For i As Integer = 1 To 1000
                     If i = 1000 Then
                         notifyIcon.Dispose()
