@@ -90,6 +90,8 @@ Partial Public Class FormMain
 
                 Dim sqlConnection1 As New SqlConnection(connString)
                 Dim cmd As New SqlCommand
+                ' Only a database that this run took offline is brought online again.
+                Dim takenOffline As Boolean = False
 
                 sqlConnection1.Open()
 
@@ -124,6 +126,7 @@ Partial Public Class FormMain
                         ' Change database to offline
                         cmd.CommandText = "USE master ALTER DATABASE [" + db.Replace("]", "]]") + "] SET OFFLINE WITH ROLLBACK IMMEDIATE"
                         cmd.ExecuteNonQuery()
+                        takenOffline = True
                     End If
 
                     ' sysdatabases.filename holds only the primary data file path as the server
@@ -152,7 +155,7 @@ Partial Public Class FormMain
 
                     'Bring db back online
                     cmd.CommandText = "USE master ALTER DATABASE [" + db.Replace("]", "]]") + "] SET ONLINE WITH ROLLBACK IMMEDIATE"
-                    cmd.ExecuteNonQuery()
+                    If takenOffline Then cmd.ExecuteNonQuery()
 
                     sqlConnection1.Close()
 
@@ -162,7 +165,7 @@ Partial Public Class FormMain
 
                     'Bring db back online
                     cmd.CommandText = "USE master ALTER DATABASE [" + db.Replace("]", "]]") + "] SET ONLINE WITH ROLLBACK IMMEDIATE"
-                    cmd.ExecuteNonQuery()
+                    If takenOffline Then cmd.ExecuteNonQuery()
 
                     sqlConnection1.Close()
 
