@@ -119,6 +119,7 @@ Partial Public Class FormMain
                                 ' Answering No ends the whole run. Databases copied earlier in the
                                 ' loop get no mirror copy, compression or e-mail, and the Finally
                                 ' block still saves the manual settings.
+                                sqlConnection1.Close()
                                 Return
                             End If
                         End If
