@@ -488,6 +488,8 @@ Partial Public Class FormMain
                     sdbResult = sdbResult + "Database " + db + " is ONLINE  " + ControlChars.NewLine
                 End If
 
+                conn.Close()
+
             Catch ex As Exception
                 MessageBox.Show(If(ex.InnerException IsNot Nothing, ex.InnerException.Message, ex.Message))
                 Return
