@@ -897,6 +897,7 @@ Partial Public Class FormMain
             If state.ToString().ToUpper() = "SIMPLE" Then
                 isFullRecoveryMode = False
             End If
+            sqlConn.Close()
         Catch ex As Exception
             MessageBox.Show(ex.ToString())
         End Try
@@ -916,6 +917,7 @@ Partial Public Class FormMain
             sqlComm.CommandText = "alter database [" & strDB.Replace("]", "]]") & "]  set RECOVERY FULL"
             Dim rowsAffected As Object
             rowsAffected = sqlComm.ExecuteScalar()
+            sqlConn.Close()
         Catch ex As Exception
             ' Errors are shown but not rethrown, so a caller cannot tell whether the change took
             ' effect.
