@@ -849,10 +849,9 @@ Partial Public Class FormMain
                 Dim count As Decimal = 1
                 Dim z7filepath As String = Nothing
                 For Each df As DeleteFileInfo In dcfiles
-                    ' NumericUpDown.Value is Decimal, hence the Decimal counter. Files past that
-                    ' position in the sorted order are deleted: a value of 3 with 5 files deletes
-                    ' the 4th and 5th.
-                    If count > NumericUpDownDay.Value Then
+                    ' Files past noOfFiles in the sorted order are deleted: a value of 3 with 5
+                    ' files deletes the 4th and 5th.
+                    If count > noOfFiles Then
 
                         'remove the 7z file
                         If df.FileName.EndsWith("bak") Then
