@@ -726,6 +726,9 @@ Partial Public Class FormMain
                         If path.ToLower().EndsWith("\manual") Then
                             path = System.IO.Path.GetFullPath(path + "\..\..")
                         End If
+                        If path.ToLower().EndsWith("\tran") Then
+                            path = System.IO.Path.GetFullPath(path + "\..\..\..")
+                        End If
                         If path.ToLower().EndsWith("\schedule") Then
                             folder = path + "\Full"
                         ElseIf path.ToLower().EndsWith("\backup") Then
