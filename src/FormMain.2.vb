@@ -169,8 +169,8 @@ Partial Public Class FormMain
 
                     logText += "Manual backup Database " & database.ToString & " to " & smoBackup.Devices(0).Name & " completed @" & DateTime.Now.ToString & vbCrLf
                 Catch ex As Exception
-                    MessageBox.Show("Manual backup Database " & database.ToString & " failed " & ex.InnerException.Message.ToString())
-                    logText += "Manual backup Database " & database.ToString & " failed " & ex.InnerException.Message.ToString() & " @" & DateTime.Now.ToString & vbCrLf
+                    MessageBox.Show("Manual backup Database " & database.ToString & " failed " & If(ex.InnerException, ex).Message.ToString())
+                    logText += "Manual backup Database " & database.ToString & " failed " & If(ex.InnerException, ex).Message.ToString() & " @" & DateTime.Now.ToString & vbCrLf
                     ButtonShrink.Enabled = True
                     Exit Sub
                 End Try
