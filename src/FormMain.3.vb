@@ -146,7 +146,7 @@ Partial Public Class FormMain
                 buttonOffline.Enabled = False
                 buttonOnline.Visible = False
                 buttonDbStatus.Visible = False
-                ButtonSchedule.Enabled = True
+                ButtonSchedule.Enabled = False
 
             Finally
                 Me.Cursor = Cursors.Default
