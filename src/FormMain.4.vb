@@ -328,9 +328,9 @@ Partial Public Class FormMain
         Me._sourceLoginSecure = False
         For Each item As String In params
             If item.ToLower.StartsWith("server") Then
-                ' Each item is expected as key:value. Only the text up to the next colon is kept,
-                ' and an item with no colon leaves temp(1) out of range.
-                Dim temp() As String = item.Split(New Char() {CType(":", Char)})
+                ' Each item is expected as key:value. The value is all the text after the first
+                ' colon, and an item with no colon leaves temp(1) out of range.
+                Dim temp() As String = item.Split(New Char() {CType(":", Char)}, 2)
                 Me.TextBoxSourceServer.Text = temp(1)
                 temp = Nothing
             ElseIf item.ToLower.StartsWith("db") Then
@@ -352,11 +352,11 @@ Partial Public Class FormMain
                     End If
                 Next i
             ElseIf item.ToLower.StartsWith("uid") Then
-                Dim temp() As String = item.Split(New Char() {CType(":", Char)})
+                Dim temp() As String = item.Split(New Char() {CType(":", Char)}, 2)
                 Me._sourceLogin = temp(1)
                 temp = Nothing
             ElseIf item.ToLower.StartsWith("pwd") Then
-                Dim temp() As String = item.Split(New Char() {CType(":", Char)})
+                Dim temp() As String = item.Split(New Char() {CType(":", Char)}, 2)
                 Me._sourcePassword = temp(1)
                 temp = Nothing
             End If
@@ -480,17 +480,17 @@ Partial Public Class FormMain
         Me._sourceLoginSecure = False
         For Each item As String In params
             If item.ToLower.StartsWith("server") Then
-                Dim temp() As String = item.Split(New Char() {CType(":", Char)})
+                Dim temp() As String = item.Split(New Char() {CType(":", Char)}, 2)
                 Me.TextBoxSourceServer.Text = temp(1)
                 temp = Nothing
             ElseIf item.ToLower.StartsWith("db") Then
                 connect = item.Split(New Char() {CType(":", Char)})
             ElseIf item.ToLower.StartsWith("uid") Then
-                Dim temp() As String = item.Split(New Char() {CType(":", Char)})
+                Dim temp() As String = item.Split(New Char() {CType(":", Char)}, 2)
                 Me._sourceLogin = temp(1)
                 temp = Nothing
             ElseIf item.ToLower.StartsWith("pwd") Then
-                Dim temp() As String = item.Split(New Char() {CType(":", Char)})
+                Dim temp() As String = item.Split(New Char() {CType(":", Char)}, 2)
                 Me._sourcePassword = temp(1)
                 temp = Nothing
             End If
