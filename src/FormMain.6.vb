@@ -153,12 +153,12 @@ Partial Public Class FormMain
     End Sub
 
     Public Shared Function isLocalDrive(ByVal strPath As String) As Boolean
-        ' A null or empty path returns False. A path starting with \\ returns True without any
-        ' drive lookup.
+        ' A null or empty path returns False. A path starting with \\ is a network share and
+        ' returns False without any drive lookup.
         isLocalDrive = False
         If Not String.IsNullOrEmpty(strPath) Then
             If strPath.StartsWith("\\") Then
-                isLocalDrive = True
+                isLocalDrive = False
             Else
                 Dim drive As System.IO.DriveInfo = New System.IO.DriveInfo(strPath)
                 ' Network and removable drives count as not local; every other drive type counts
