@@ -28,48 +28,37 @@ Public Class Crypto
         Public Const FORMAT_MESSAGE_FROM_SYSTEM As UInteger = 4096
         <DllImport(CryptDll, EntryPoint:="CryptAcquireContext", SetLastError:=True)> _
         Public Shared Function CryptAcquireContext(ByRef phProv As IntPtr, pszContainer As String, pszProvider As String, dwProvType As UInteger, dwFlags As UInteger) As Boolean
-            ' Leave the block empty.
         End Function
         <DllImport(CryptDll, EntryPoint:="CryptReleaseContext")> _
         Public Shared Function CryptReleaseContext(hProv As IntPtr, dwFlags As UInteger) As Boolean
-            ' Leave the block empty.
         End Function
         <DllImport(CryptDll, EntryPoint:="CryptDeriveKey", SetLastError:=True)> _
         Public Shared Function CryptDeriveKey(hProv As IntPtr, Algid As UInteger, hBaseData As IntPtr, dwFlags As UInteger, ByRef phKey As IntPtr) As Boolean
-            ' Leave the block empty.
         End Function
         <DllImport(CryptDll, EntryPoint:="CryptCreateHash", SetLastError:=True)> _
         Public Shared Function CryptCreateHash(hProv As IntPtr, Algid As UInteger, hKey As IntPtr, dwFlags As UInteger, ByRef phHash As IntPtr) As Boolean
-            ' Leave the block empty.
         End Function
         <DllImport(CryptDll, EntryPoint:="CryptHashData", SetLastError:=True)> _
         Public Shared Function CryptHashData(hHash As IntPtr, pbData As Byte(), dwDataLen As UInteger, dwFlags As UInteger) As Boolean
-            ' Leave the block empty.
         End Function
         <DllImport(CryptDll, EntryPoint:="CryptEncrypt", SetLastError:=True)> _
         Public Shared Function CryptEncrypt(hKey As IntPtr, hHash As IntPtr, [Final] As Boolean, dwFlags As UInteger, pbData As Byte(), ByRef pdwDataLen As UInteger, dwBufLen As UInteger) As Boolean
-            ' Leave the block empty.
         End Function
         <DllImport(CryptDll, EntryPoint:="CryptDecrypt", SetLastError:=True)> _
         Public Shared Function CryptDecrypt(hKey As IntPtr, hHash As IntPtr, [Final] As Boolean, dwFlags As UInteger, pbData As Byte(), ByRef pdwDataLen As UInteger) As Boolean
-            ' Leave the block empty.
         End Function
         <DllImport(CryptDll, EntryPoint:="CryptDestroyHash")> _
         Public Shared Function CryptDestroyHash(hHash As IntPtr) As Boolean
-            ' Leave the block empty.
         End Function
         <DllImport(CryptDll, EntryPoint:="CryptDestroyKey")> _
         Public Shared Function CryptDestroyKey(hKey As IntPtr) As Boolean
-            ' Leave the block empty.
         End Function
         <DllImport(KernelDll, EntryPoint:="GetLastError")> _
         Public Shared Function GetLastError() As UInteger
-            ' Leave the block empty.
         End Function
         <DllImport(KernelDll, EntryPoint:="FormatMessage")> _
         Public Shared Function FormatMessage(dwFlags As UInteger, lpSource As String, dwMessageId As UInteger, dwLanguageId As UInteger, lpBuffer As StringBuilder, _
             nSize As UInteger, Arguments As String()) As UInteger
-            ' Leave the block empty.
         End Function
         'Algorithm identifiers
         Public Shared ReadOnly CALG_MD5 As UInteger = ALG_CLASS_HASH Or ALG_TYPE_ANY Or ALG_SID_MD5
