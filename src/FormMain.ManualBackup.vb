@@ -210,7 +210,7 @@ Partial Public Class FormMain
                     threadData1 = CheckPath(backupPath) + "\" + backupFile & ";" & CheckPath(backupPath) & ";" & backupFile
                 End If
 
-                Dim backupMirror As New Thread(AddressOf copyToLatestFolder) ' Indent
+                Dim backupMirror As New Thread(AddressOf copyToLatestFolder)
                 backupMirror.Start(threadData1)
             Next
 
@@ -247,16 +247,16 @@ Partial Public Class FormMain
                                         threadData1 = CheckPath(backupPath) + "\" + backupFile & ";" & CheckPath(mirrorBackupPath) & ";" & backupFile
                                     End If
 
-                                    Dim backupMirror As New Thread(AddressOf copyFile) ' Indent
+                                    Dim backupMirror As New Thread(AddressOf copyFile)
                                     backupMirror.Start(fileData)
 
-                                    Dim backupMirror1 As New Thread(AddressOf copyToLatestFolder) ' Indent
+                                    Dim backupMirror1 As New Thread(AddressOf copyToLatestFolder)
                                     backupMirror1.Start(threadData1)
 
 
                                     logText += "Mirroring backup file for Manual" & backupType & " backup of Database " & databases(x) & " completed @ " & DateTime.Now.ToString() & vbCrLf
                                 Else
-                                    Dim showWarning As New Thread(AddressOf showMsg) ' Indent
+                                    Dim showWarning As New Thread(AddressOf showMsg)
                                     showWarning.Start(mirrorBackupPath + " is write Protected, Can not be copied !")
                                 End If
                             ElseIf mirrorBackupPath <> "" Then
@@ -278,14 +278,14 @@ Partial Public Class FormMain
                                         fileData = CheckPath(backupPath) + "\" + backupFile & ";" & CheckPath(mirrorBackupPath1) + "\" + backupFile
                                         threadData1 = CheckPath(backupPath) + "\" + backupFile & ";" & CheckPath(mirrorBackupPath1) & ";" & backupFile
                                     End If
-                                    Dim backupMirror As New Thread(AddressOf copyFile) ' Indent
+                                    Dim backupMirror As New Thread(AddressOf copyFile)
                                     backupMirror.Start(fileData)
 
-                                    Dim backupMirror1 As New Thread(AddressOf copyToLatestFolder) ' Indent
+                                    Dim backupMirror1 As New Thread(AddressOf copyToLatestFolder)
                                     backupMirror1.Start(threadData1)
 
                                 Else
-                                    Dim showWarning As New Thread(AddressOf showMsg) ' Indent
+                                    Dim showWarning As New Thread(AddressOf showMsg)
                                     showWarning.Start(mirrorBackupPath1 + " is write Protected, Can not be copied !")
                                 End If
                             End If
