@@ -31,11 +31,11 @@ Public Class BackupConfig
     Private _sourceLogin As String
     Private _sourcePassword As String
     Private _connectDB As String
-    Private _MFolder As String
-    Private _MmirrorFolder As String
-    Private _MmirrorFolder1 As String
-    Private _Mverify As Boolean = True
-    Private _McheckSum As Boolean = True
+    Private _destinationLogin As String
+    Private _destinationLoginSecure As String
+    Private _destinationPassword As String
+    Private _destinationServer As Boolean = True
+    Private _databaseNamePrefix As Boolean = True
 
     Public Sub New(backupType As BackupTypes)
         _backupTypes = backupType
@@ -87,26 +87,26 @@ Public Class BackupConfig
     End Property
     Public Property DestinationLoginSecure() As String
         Get
-            Return _MmirrorFolder
+            Return _destinationLoginSecure
         End Get
         Set(value As String)
-            _MmirrorFolder = value
+            _destinationLoginSecure = value
         End Set
     End Property
     Public Property DestinationLogin() As String
         Get
-            Return _MFolder
+            Return _destinationLogin
         End Get
         Set(value As String)
-            _MFolder = value
+            _destinationLogin = value
         End Set
     End Property
     Public Property DestinationPassword() As String
         Get
-            Return _MmirrorFolder1
+            Return _destinationPassword
         End Get
         Set(value As String)
-            _MmirrorFolder1 = value
+            _destinationPassword = value
         End Set
     End Property
 
@@ -177,10 +177,10 @@ Public Class BackupConfig
 
     Public Property DestinationServer() As Boolean
         Get
-            Return _Mverify
+            Return _destinationServer
         End Get
         Set(value As Boolean)
-            _Mverify = value
+            _destinationServer = value
         End Set
     End Property
     Public Property CompressBackup() As Boolean
@@ -194,10 +194,10 @@ Public Class BackupConfig
 
     Public Property DatabaseNamePrefix() As Boolean
         Get
-            Return _McheckSum
+            Return _databaseNamePrefix
         End Get
         Set(value As Boolean)
-            _McheckSum = value
+            _databaseNamePrefix = value
         End Set
     End Property
 
