@@ -41,7 +41,6 @@ Public Class BackupConfig
         _backupTypes = backupType
     End Sub
     Public Sub New()
-        Dim dt As DateTime = Date.Now
     End Sub
 
     Public Property Verify() As Boolean

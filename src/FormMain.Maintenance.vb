@@ -135,18 +135,14 @@ Partial Public Class FormMain
             delFileInfo.Sort()
             ' Index 7 is the eighth sorted entry, so the eight newest backups are kept.
             Dim compareDate As DateTime = CType(delFileInfo.Item(keepFiles), DeleteFileInfo).FileDate
-            Dim cnt As Integer = 1
-
 
             For Each bkFile As String In backupFiles
                 Dim delf As System.IO.FileInfo = My.Computer.FileSystem.GetFileInfo(bkFile)
-                Dim delf1 As New DeleteFileInfo()
                 ' The comparison is strict, so a file with the same timestamp as the cutoff is
                 ' kept.
                 If (delf.LastWriteTime < compareDate) Then
                     System.IO.File.Delete(delf.FullName)
                 End If
-                cnt = cnt + 1
             Next
 
         End If
@@ -319,31 +315,25 @@ Partial Public Class FormMain
                     ' cutoff, and files strictly older than its date are deleted. For example,
                     ' with keepFiles 5 and eight files, the sixth sorted entry sets the cutoff.
                     Dim compareDate As DateTime = CType(delFileInfo.Item(keepFiles), DeleteFileInfo).FileDate
-                    Dim cnt As Integer = 1
 
                     For Each delFile As String In dbFiles
                         Dim delf As System.IO.FileInfo = My.Computer.FileSystem.GetFileInfo(delFile)
-                        Dim delf1 As New DeleteFileInfo()
                         If (delf.LastWriteTime < compareDate) Then
                             System.IO.File.Delete(delf.FullName)
                             deletedFileNumber = deletedFileNumber + 1
                         End If
-                        cnt = cnt + 1
                     Next
 
                     If Directory.Exists(bkTypeSetting.MirrorFolder) Then
                         delFiles = Nothing
                         Dim delMirrorFiles As System.Collections.ObjectModel.ReadOnlyCollection(Of String)
-                        Dim files As Integer = 1
                         delMirrorFiles = My.Computer.FileSystem.GetFiles(bkTypeSetting.MirrorFolder, Microsoft.VisualBasic.FileIO.SearchOption.SearchTopLevelOnly, (Replace(Replace(dbName.ToString, "[", ""), "]", "") & "-*" & "Sch" & ".bak"))
-                        Dim delMirrorFileInfo As New System.Collections.ArrayList()
 
                         If (delMirrorFiles Is Nothing) Then
                             Exit Function
                         Else
                             For Each delFile As String In delMirrorFiles
                                 Dim delf As System.IO.FileInfo = My.Computer.FileSystem.GetFileInfo(delFile)
-                                Dim delf1 As New DeleteFileInfo()
                                 ' Mirror copies are judged against the cutoff taken from the main
                                 ' folder, not a cutoff of their own. Deletions here are added to
                                 ' deletedFileNumber, so the log reports them as main backup files.
@@ -351,28 +341,23 @@ Partial Public Class FormMain
                                     System.IO.File.Delete(delf.FullName)
                                     deletedFileNumber = deletedFileNumber + 1
                                 End If
-                                files = files + 1
                             Next
                         End If
                     End If
                     If Directory.Exists(bkTypeSetting.MirrorFolder1) Then
                         delFiles = Nothing
                         Dim delMirrorFiles As System.Collections.ObjectModel.ReadOnlyCollection(Of String)
-                        Dim files As Integer = 1
                         delMirrorFiles = My.Computer.FileSystem.GetFiles(bkTypeSetting.MirrorFolder1, Microsoft.VisualBasic.FileIO.SearchOption.SearchTopLevelOnly, (Replace(Replace(dbName.ToString, "[", ""), "]", "") & "-*" & "Sch" & ".bak"))
-                        Dim delMirrorFileInfo As New System.Collections.ArrayList()
 
                         If (delMirrorFiles Is Nothing) Then
                             Exit Function
                         Else
                             For Each delFile As String In delMirrorFiles
                                 Dim delf As System.IO.FileInfo = My.Computer.FileSystem.GetFileInfo(delFile)
-                                Dim delf1 As New DeleteFileInfo()
                                 If (delf.LastWriteTime < compareDate) Then
                                     System.IO.File.Delete(delf.FullName)
                                     deletedFileNumber = deletedFileNumber + 1
                                 End If
-                                files = files + 1
                             Next
                         End If
                     End If
@@ -409,16 +394,13 @@ Partial Public Class FormMain
                     delFileInfo.Sort()
                     Dim compareDate As DateTime = DateAdd(DateInterval.Day, bkTypeSetting.DeleteAfter * -1, Date.Now.Date)
 
-                    Dim cnt As Integer = 1
 
                     For Each delFile As String In delFiles
                         Dim delf As System.IO.FileInfo = My.Computer.FileSystem.GetFileInfo(delFile)
-                        Dim delf1 As New DeleteFileInfo()
                         If (delf.LastWriteTime < compareDate) Then
                             System.IO.File.Delete(delf.FullName)
                             deletedFileNumber = deletedFileNumber + 1
                         End If
-                        cnt = cnt + 1
                     Next
                     If Directory.Exists(bkTypeSetting.MirrorFolder) Then
                         delFiles = My.Computer.FileSystem.GetFiles(bkTypeSetting.MirrorFolder, Microsoft.VisualBasic.FileIO.SearchOption.SearchTopLevelOnly, (Replace(Replace(dbName.ToString, "[", ""), "]", "") & "-*" & "TRAN-" & "Sch" & ".bak"))

@@ -30,7 +30,6 @@ Partial Public Class FormMain
         Try
             Select Case backupType
                 Case BackupConfig.BackupTypes.Full
-                    Dim trnFile As String = logfile & "transaction.dat"
                     logfile = logfile & "full.dat"
                     backupStatus = "Full"
                 Case BackupConfig.BackupTypes.Transaction

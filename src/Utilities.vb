@@ -669,8 +669,6 @@ Module Utilities
                 Dim restoreName As String = "Bak_" + dbName
                 logMessage = logMessage & "Database Name : " + restoreName + vbCrLf
 
-                Dim tVal As String = sDBDataFilePath + "\" + dbName + ".mdf"
-
 
                 'Restore to secondary server
                 Dim svrRestore As Restore = New Restore()
