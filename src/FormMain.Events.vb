@@ -60,7 +60,7 @@ Partial Public Class FormMain
         If Not String.IsNullOrEmpty(TextBoxSourceServer.Text.Trim) Then
             ' Split always returns at least one element, and the first one is the host. For
             ' example "SRV01\SQL2012" gives "SRV01". A host starting with "." counts as local.
-            Dim _s() As String = TextBoxSourceServer.Text.Split(New Char() {CType("\", Char)})
+            Dim _s() As String = TextBoxSourceServer.Text.Split(New Char() {"\"c})
             ' _s.Length is always at least 1 here.
             If _s.Length > 0 Then
                 If _s(0).ToUpper = Environment.MachineName.ToUpper Or _s(0).ToUpper.StartsWith(".") Then
@@ -89,7 +89,7 @@ Partial Public Class FormMain
         If TextBoxSourceServer.Text.ToLower.StartsWith(".\") Or TextBoxSourceServer.Text.ToLower.Contains(Environment.MachineName.ToLower) Then
             _fd.SelectedPath = "\\" & Environment.MachineName & "\D\Backup"
         ElseIf String.IsNullOrEmpty(TextBoxSourceServer.Text) = False Then
-            Dim _s() As String = TextBoxSourceServer.Text.Split(New Char() {CType("\", Char)})
+            Dim _s() As String = TextBoxSourceServer.Text.Split(New Char() {"\"c})
             If _s.Length > 0 Then
                 _fd.SelectedPath = "\\" & _s(0) & "\D\Backup"
             End If
@@ -232,7 +232,7 @@ Partial Public Class FormMain
             ' Both saves run, with False first and then True, before the scheduler is started.
             saveSettings(False)
             saveSettings(True)
-            Dim _s() As String = TextBoxSourceServer.Text.Split(New Char() {CType("\", Char)})
+            Dim _s() As String = TextBoxSourceServer.Text.Split(New Char() {"\"c})
             ' The scheduler is started only when the host part exactly matches this machine's
             ' name, ignoring case. A server written as ".\instance" does not match, so nothing is
             ' launched for it.
@@ -330,18 +330,18 @@ Partial Public Class FormMain
             If item.ToLower.StartsWith("server") Then
                 ' Each item is expected as key:value. The value is all the text after the first
                 ' colon, and an item with no colon leaves temp(1) out of range.
-                Dim temp() As String = item.Split(New Char() {CType(":", Char)}, 2)
+                Dim temp() As String = item.Split(New Char() {":"c}, 2)
                 Me.TextBoxSourceServer.Text = temp(1)
                 temp = Nothing
             ElseIf item.ToLower.StartsWith("db") Then
-                connect = item.Split(New Char() {CType(":", Char)})
+                connect = item.Split(New Char() {":"c})
                 ' The loop bound is fixed when the loop starts, but connect is replaced inside it.
                 ' For "db:Sales,Sales_P,Hr" the colon split gives {"db","Sales,Sales_P,Hr"}; at i
                 ' = 1 connect becomes {"Sales","Sales_P","Hr"}, and that array is what the checks
                 ' further down use.
                 For i As Integer = 0 To connect.Length - 1
                     If connect(i).ToLower <> "db" Then
-                        connect = connect(i).Split(New Char() {CType(",", Char)})
+                        connect = connect(i).Split(New Char() {","c})
                         ' connectedDB ends up as the last listed name that does not end in "_P".
                         ' In the example above that is "Hr", not "Sales".
                         For j As Integer = 0 To connect.Length - 1
@@ -352,11 +352,11 @@ Partial Public Class FormMain
                     End If
                 Next i
             ElseIf item.ToLower.StartsWith("uid") Then
-                Dim temp() As String = item.Split(New Char() {CType(":", Char)}, 2)
+                Dim temp() As String = item.Split(New Char() {":"c}, 2)
                 Me._sourceLogin = temp(1)
                 temp = Nothing
             ElseIf item.ToLower.StartsWith("pwd") Then
-                Dim temp() As String = item.Split(New Char() {CType(":", Char)}, 2)
+                Dim temp() As String = item.Split(New Char() {":"c}, 2)
                 Me._sourcePassword = temp(1)
                 temp = Nothing
             End If
@@ -480,17 +480,17 @@ Partial Public Class FormMain
         Me._sourceLoginSecure = False
         For Each item As String In params
             If item.ToLower.StartsWith("server") Then
-                Dim temp() As String = item.Split(New Char() {CType(":", Char)}, 2)
+                Dim temp() As String = item.Split(New Char() {":"c}, 2)
                 Me.TextBoxSourceServer.Text = temp(1)
                 temp = Nothing
             ElseIf item.ToLower.StartsWith("db") Then
-                connect = item.Split(New Char() {CType(":", Char)})
+                connect = item.Split(New Char() {":"c})
             ElseIf item.ToLower.StartsWith("uid") Then
-                Dim temp() As String = item.Split(New Char() {CType(":", Char)}, 2)
+                Dim temp() As String = item.Split(New Char() {":"c}, 2)
                 Me._sourceLogin = temp(1)
                 temp = Nothing
             ElseIf item.ToLower.StartsWith("pwd") Then
-                Dim temp() As String = item.Split(New Char() {CType(":", Char)}, 2)
+                Dim temp() As String = item.Split(New Char() {":"c}, 2)
                 Me._sourcePassword = temp(1)
                 temp = Nothing
             End If
@@ -522,7 +522,7 @@ Partial Public Class FormMain
         Dim _scheduleDatabases() As String = {""}
         ' For "db:Sales,Hr", connect(1) is "Sales,Hr", which gives {"Sales","Hr"}. Without a db
         ' item no database is checked.
-        If connect IsNot Nothing Then _scheduleDatabases = connect(1).Split(New Char() {CType(",", Char)})
+        If connect IsNot Nothing Then _scheduleDatabases = connect(1).Split(New Char() {","c})
         For Each _backup As String In _scheduleDatabases
             For x As Integer = 0 To Me.CheckedListBoxDataBases.Items.Count - 1
                 If Me.CheckedListBoxDataBases.Items(x).ToString.ToLower = "[" & _backup.ToLower & "]" Then

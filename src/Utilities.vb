@@ -202,7 +202,7 @@ Module Utilities
     Public Function getDecodePwd(strPwd As String) As String
         Dim returnValue As String = String.Empty
 
-        Dim arrPwd As String() = strPwd.Split(CType("~", [Char]))
+        Dim arrPwd As String() = strPwd.Split("~"c)
         For idx As Integer = arrPwd.Length - 1 To 0 Step -1
             If Not String.IsNullOrEmpty(arrPwd(idx)) And arrPwd(idx) <> "~" Then
                 Dim temp As Integer = (Integer.Parse(arrPwd(idx))) + 5
@@ -248,7 +248,7 @@ Module Utilities
             End If
             ''************************check server******************
             If srcServer.ToLower().Contains("\") And Not srcServer.ToLower().Contains(Environment.MachineName.ToLower()) Then
-                Dim arrSr As String() = srcServer.Split(CType("\", [Char]))
+                Dim arrSr As String() = srcServer.Split("\"c)
                 bakPath = "\\" & arrSr(0) & "\" & bakPath
                 bakPath = bakPath.Replace(":", "")
             End If
