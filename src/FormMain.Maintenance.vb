@@ -77,7 +77,7 @@ Partial Public Class FormMain
             ' This builds the suffix -yyyy-MM-dd-HH-mm-ss.bak with zero-padded parts, for example
             ' Sales-YYYY-MM-DD-HH-MM-SS.bak. Two backups of one database in the same second get
             ' the same name.
-            Dim bkFile As String = "-" & CType(bdt.Year, String) & _
+            Dim bkFile As String = "-" & bdt.Year & _
                        "-" & String.Format("{0:00}", bdt.Month) & _
                        "-" & String.Format("{0:00}", bdt.Day) & _
                        "-" & String.Format("{0:00}", bdt.Hour) & _
@@ -179,7 +179,7 @@ Partial Public Class FormMain
             freeSpace = drive.AvailableFreeSpace
 
         End If
-        Return Double.Parse(freeSpace.ToString())
+        Return freeSpace
 
     End Function
 
@@ -190,7 +190,7 @@ Partial Public Class FormMain
         ' SMO reports these three values in kilobytes. Multiplying by 1024 gives bytes, the same
         ' unit getFreeDiskSpace returns. For example, 500 + 100 + 400 KB = 1000 KB = 1,024,000
         ' bytes.
-        Return (CDbl(db.DataSpaceUsage.ToString) + CDbl(db.IndexSpaceUsage.ToString) + CDbl(db.SpaceAvailable.ToString)) * 1024
+        Return (db.DataSpaceUsage + db.IndexSpaceUsage + db.SpaceAvailable) * 1024
     End Function
     Public Shared Sub checkScheduleBackup()
 

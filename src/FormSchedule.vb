@@ -33,8 +33,8 @@ Public Class FormSchedule
             ' Clears hour, minute and second of the picked date, then adds the time picker's hour
             ' and minute; its seconds are not carried over.
             Dim dtStartTM As Date = Me.dtStartDt.Value.AddHours(0 - Me.dtStartDt.Value.Hour).AddMinutes(0 - Me.dtStartDt.Value.Minute).AddSeconds(0 - Me.dtStartDt.Value.Second)
-            dtStartTM = dtStartTM.AddHours(Double.Parse(Me.dtStartTM.Value.Hour.ToString))
-            dtStartTM = dtStartTM.AddMinutes(Double.Parse(Me.dtStartTM.Value.Minute.ToString))
+            dtStartTM = dtStartTM.AddHours(Me.dtStartTM.Value.Hour)
+            dtStartTM = dtStartTM.AddMinutes(Me.dtStartTM.Value.Minute)
             StartDt = dtStartTM
 
             Dim mins As Integer

@@ -148,7 +148,7 @@ Public Class DataTransfer
             End If
             Dim FileInfo As New FileInfo(FilePath & FileName)
             ' Files larger than Int32.MaxValue bytes (about 2 GB) throw OverflowException here.
-            FileInfoSize = Convert.ToInt32(FileInfo.Length.ToString)
+            FileInfoSize = Convert.ToInt32(FileInfo.Length)
             ' The trimmed file name goes to the server as the myfile query parameter.
             Url = Url & "?myfile=" & Uri.EscapeDataString(FileName.Trim())
             Dim myFileStream As FileStream = New FileStream(FilePath & FileName, FileMode.Open)
