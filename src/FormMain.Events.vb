@@ -139,7 +139,7 @@ Partial Public Class FormMain
         _fd = Nothing
     End Sub
 
-    Private Sub TextBox2_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBoxFolder.TextChanged
+    Private Sub TextBoxFolder_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBoxFolder.TextChanged
         DataChanged(True)
     End Sub
 
