@@ -251,8 +251,7 @@ Partial Public Class FormMain
                         MessageBox.Show("Smart Scheduler can not load !" & ex.ToString, "Backup Schedule", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     End Try
                 Else
-                    Dim pricesMessage As String = "Smart Scheduler application not found !"
-                    MessageBox.Show(pricesMessage, "Backup Schedule", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    MessageBox.Show("Smart Scheduler application not found !", "Backup Schedule", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End If
             End If
         End If
