@@ -574,7 +574,7 @@ Partial Public Class FormMain
         ' CheckedChanged also fires when the button is unchecked, so the work runs only for the
         ' newly checked one.
         If radioManual.Checked Then
-            Me.backUpModeChnaged(False)
+            Me.backUpModeChanged(False)
             Me.RadioButtonBackupFiles.Checked = True
             loadManualConfig()
         End If
@@ -584,7 +584,7 @@ Partial Public Class FormMain
     ''' The connection state is read from the connect button's caption. With "Connect" showing, the
     ''' save, email, refresh and type controls are disabled whatever isEnable is.
     ''' </summary>
-    Private Sub backUpModeChnaged(ByVal isEnable As Boolean)
+    Private Sub backUpModeChanged(ByVal isEnable As Boolean)
         Me.ButtonSave.Visible = isEnable
         Me.ButtonBackup.Visible = isEnable
         Me.RadioButtonBackupDays.Visible = isEnable
@@ -628,13 +628,13 @@ Partial Public Class FormMain
 
     Private Sub radioSchedule_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles radioSchedule.CheckedChanged
         If radioSchedule.Checked Then
-            Me.backUpModeChnaged(True)
+            Me.backUpModeChanged(True)
             Me.buttonMBackup.Visible = False
             Me.ButtonSchedule.Visible = False
             Me.ButtonShrink.Visible = False
             Me.chkZipCompress.Visible = False
             Me.GroupBox4.Visible = False
-            ' This must come after backUpModeChnaged, because that call sets _isManual back to
+            ' This must come after backUpModeChanged, because that call sets _isManual back to
             ' True in its non-offline branch.
             Me._isManual = False
 
@@ -672,14 +672,14 @@ Partial Public Class FormMain
 
     Private Sub radioOffline_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles radioOffline.CheckedChanged
         If Me.radioOffline.Checked Then
-            Me.backUpModeChnaged(False)
+            Me.backUpModeChanged(False)
             Me.chkZipCompress.Visible = True
             Me.Label4.Visible = True
             Me.NumericUpDownDay.Visible = True
             Me.RadioButtonBackupFiles.Visible = True
             Me.RadioButtonBackupFiles.Checked = True
             Me.ComboBoxBackupTypes.Text = "Full"
-            ' This is set after backUpModeChnaged for the same reason, since that call can set
+            ' This is set after backUpModeChanged for the same reason, since that call can set
             ' _isManual to True.
             Me._isManual = False
             ' The online and status buttons are shown only while connected.
