@@ -17,8 +17,8 @@ Partial Public Class FormMain
         Dim currTime As DateTime = Now()
         Dim backupType As String = ComboBoxBackupTypes.Text()
         Dim copyFailiure As Boolean = False
-        Dim fileName As String = ""
-        Dim mirrorFileName As String = ""
+        Dim currentLogFile As String = ""
+        Dim historyLogFile As String = ""
         Dim date_str As String
         Dim now_ As DateTime = DateTime.Now ' Date Time used in the backup file name
         Dim logPath As String = ""
@@ -31,8 +31,8 @@ Partial Public Class FormMain
             If Not My.Computer.FileSystem.DirectoryExists(logPath) Then
                 My.Computer.FileSystem.CreateDirectory(logPath)
             End If
-            fileName = logPath & "\CURRENT_LOG_Manual.log"
-            mirrorFileName = logPath & "\HISTORY_LOG_Manual.log"
+            currentLogFile = logPath & "\CURRENT_LOG_Manual.log"
+            historyLogFile = logPath & "\HISTORY_LOG_Manual.log"
 
             logText += "SQL Server Backup Log:" & vbCrLf
             logText += "Date Begin:" & currTime.ToString & vbCrLf
@@ -348,8 +348,8 @@ Partial Public Class FormMain
             End If
             ButtonShrink.Enabled = True
 
-            If Not File.Exists(mirrorFileName) OrElse Not My.Computer.FileSystem.GetFileInfo(mirrorFileName).IsReadOnly Then
-                My.Computer.FileSystem.WriteAllText(mirrorFileName, logText, True)
+            If Not File.Exists(historyLogFile) OrElse Not My.Computer.FileSystem.GetFileInfo(historyLogFile).IsReadOnly Then
+                My.Computer.FileSystem.WriteAllText(historyLogFile, logText, True)
             End If
             If Not String.IsNullOrEmpty(connectedDB) Then
                 ' Save config to db
@@ -362,8 +362,8 @@ Partial Public Class FormMain
 
         Catch excep As Exception
             logText += "Unknown error " & excep.Message & " while backup." & vbCrLf
-            If Not File.Exists(fileName) OrElse Not My.Computer.FileSystem.GetFileInfo(fileName).IsReadOnly Then
-                My.Computer.FileSystem.WriteAllText(fileName, logText, False)
+            If Not File.Exists(currentLogFile) OrElse Not My.Computer.FileSystem.GetFileInfo(currentLogFile).IsReadOnly Then
+                My.Computer.FileSystem.WriteAllText(currentLogFile, logText, False)
             End If
             Me.Cursor = Cursors.Default
             MessageBox.Show(logText)
