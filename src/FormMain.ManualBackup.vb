@@ -16,7 +16,7 @@ Partial Public Class FormMain
         Dim logText As String = ""
         Dim currTime As DateTime = Now()
         Dim backupType As String = ComboBoxBackupTypes.Text()
-        Dim copyFailiure As Boolean = False
+        Dim mirrorCopyStarted As Boolean = False
         Dim currentLogFile As String = ""
         Dim historyLogFile As String = ""
         Dim date_str As String
@@ -236,7 +236,7 @@ Partial Public Class FormMain
                             End If
                             If Directory.Exists(mirrorBackupPath) Then
                                 If isDirectoryWritable(mirrorBackupPath) Then
-                                    copyFailiure = True
+                                    mirrorCopyStarted = True
                                     Dim fileData As String
                                     If (chkZipCompress.Checked And File.Exists(CheckPath(backupPath) + "\" + file7z)) Then
                                         ' Text need to be resused several times so the variable
@@ -268,7 +268,7 @@ Partial Public Class FormMain
 
                             If Directory.Exists(mirrorBackupPath1) Then
                                 If isDirectoryWritable(mirrorBackupPath1) Then
-                                    copyFailiure = True
+                                    mirrorCopyStarted = True
                                     Dim fileData As String
                                     If (chkZipCompress.Checked And File.Exists(CheckPath(backupPath) + "\" + file7z)) Then
                                         ' Text need to be resused several times so the variable
@@ -341,7 +341,7 @@ Partial Public Class FormMain
 
             logText += "Manual Backup completed successfully @ " & Now.ToString() & vbCrLf & "End of Log."
             logText += vbCrLf & "***************************************************************" & vbCrLf
-            If Not copyFailiure Then
+            If Not mirrorCopyStarted Then
                 MessageBox.Show("Manual backup successfully done ")
             Else
                 MessageBox.Show("-- Manual backup successfully done in " & backupPath & " directory --" + vbCrLf + vbCrLf + " Backup files are being copied to Mirror folders...")
