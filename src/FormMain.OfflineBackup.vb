@@ -140,12 +140,12 @@ Partial Public Class FormMain
                     'File copy
 
                     Dim targetFilePath As String = folder + "\" + MDFFileName
-                    Dim sorceFilePath As String = currentDBLocation.ToString()
+                    Dim sourceFilePath As String = currentDBLocation.ToString()
 
                     If Not String.IsNullOrEmpty(currentDBLocation.ToString()) AndAlso folder IsNot Nothing Then
                         ' AllDialogs shows the shell progress dialog. Cancelling it throws, which
                         ' lands in the Catch that brings the database back online.
-                        Microsoft.VisualBasic.FileIO.FileSystem.CopyFile(sorceFilePath, targetFilePath, Microsoft.VisualBasic.FileIO.UIOption.AllDialogs, Microsoft.VisualBasic.FileIO.UICancelOption.ThrowException)
+                        Microsoft.VisualBasic.FileIO.FileSystem.CopyFile(sourceFilePath, targetFilePath, Microsoft.VisualBasic.FileIO.UIOption.AllDialogs, Microsoft.VisualBasic.FileIO.UICancelOption.ThrowException)
                     End If
 
                     ' The trailing comma makes the split at the mirror step end with an empty
