@@ -115,7 +115,7 @@ Partial Public Class FormMain
         End If
     End Sub
     'delete old system databases (msdb and master) backups
-    Private Shared Sub deleteDatabase(ByVal dbName As String, ByVal dbPath As String)
+    Private Shared Sub deleteOldDatabaseBackups(ByVal dbName As String, ByVal dbPath As String)
         Dim keepFiles As Integer = 7
 
         Dim backupFiles As System.Collections.ObjectModel.ReadOnlyCollection(Of String) = _
@@ -437,8 +437,8 @@ Partial Public Class FormMain
         End If
         '-----------Delete system databases backup (msdb and master)-------
         If (bkTypeSettingFile.ToLower.EndsWith("full.dat") And Not (String.IsNullOrEmpty(bkTypeSetting.Folder))) Then
-            deleteDatabase("msdb", bkTypeSetting.Folder)
-            deleteDatabase("master", bkTypeSetting.Folder)
+            deleteOldDatabaseBackups("msdb", bkTypeSetting.Folder)
+            deleteOldDatabaseBackups("master", bkTypeSetting.Folder)
         End If
         '----------End--Delete system databases backup (msdb and master)--------
 
