@@ -485,11 +485,11 @@ Partial Public Class FormMain
             Manual.Default.deleteFiles = Me.NumericUpDownDay.Value
             Manual.Default.Save()
         Catch ex As System.Configuration.ConfigurationException
-            Dim UID = Application.LocalUserAppDataPath
+            Dim userPath = Application.LocalUserAppDataPath
             Dim filename = CType(ex.InnerException, System.Configuration.ConfigurationException).Filename
             If MessageBox.Show("Backup has detected that your user settings file has become corrupted. This may be due to a crash or improper exiting of the program. Backup must reset your user settings and restart in order to continue." & Constants.vbNewLine & _
               "Click Yes to reset your user settings and continue. " & Constants.vbNewLine & _
-              "Click No if you wish to attempt manual repair or Backup will not save user setting." & Constants.vbNewLine & "User Path : " & UID, "Error", MessageBoxButtons.YesNo, MessageBoxIcon.Error) = Windows.Forms.DialogResult.Yes Then
+              "Click No if you wish to attempt manual repair or Backup will not save user setting." & Constants.vbNewLine & "User Path : " & userPath, "Error", MessageBoxButtons.YesNo, MessageBoxIcon.Error) = Windows.Forms.DialogResult.Yes Then
                 File.Delete(filename)
                 Manual.Default.Reload()
             End If
@@ -514,11 +514,11 @@ Partial Public Class FormMain
             ' configuration errors are caught here.
             Me.NumericUpDownDay.Value = Manual.Default.deleteFiles
         Catch ex As System.Configuration.ConfigurationException
-            Dim UID = Application.LocalUserAppDataPath
+            Dim userPath = Application.LocalUserAppDataPath
             Dim filename = CType(ex.InnerException, System.Configuration.ConfigurationException).Filename
             If MessageBox.Show("Backup has detected that your user settings file has become corrupted. This may be due to a crash or improper exiting of the program. Backup must reset your user settings in order to continue." & Constants.vbNewLine & _
               "Click Yes to reset your user settings and continue. " & Constants.vbNewLine & _
-              "Click No if you wish to attempt manual repair or Backup will not save user setting." & Constants.vbNewLine & "User Path : " & UID, "Error", MessageBoxButtons.YesNo, MessageBoxIcon.Error) = Windows.Forms.DialogResult.Yes Then
+              "Click No if you wish to attempt manual repair or Backup will not save user setting." & Constants.vbNewLine & "User Path : " & userPath, "Error", MessageBoxButtons.YesNo, MessageBoxIcon.Error) = Windows.Forms.DialogResult.Yes Then
                 File.Delete(filename)
                 Manual.Default.Reload()
             End If
@@ -545,11 +545,11 @@ Partial Public Class FormMain
             CheckBoxEmail.Checked = Manual.Default.isSendMail
             Me.NumericUpDownDay.Value = Manual.Default.deleteFiles
         Catch ex As System.Configuration.ConfigurationException
-            Dim UID = Application.LocalUserAppDataPath
+            Dim userPath = Application.LocalUserAppDataPath
             Dim filename = CType(ex.InnerException, System.Configuration.ConfigurationException).Filename
             If MessageBox.Show("Backup has detected that your user settings file has become corrupted. This may be due to a crash or improper exiting of the program. Backup must reset your user settings in order to continue." & Constants.vbNewLine & _
               "Click Yes to reset your user settings and continue. " & Constants.vbNewLine & _
-              "Click No if you wish to attempt manual repair or Backup will not save user setting." & Constants.vbNewLine & "User Path : " & UID, "Error", MessageBoxButtons.YesNo, MessageBoxIcon.Error) = Windows.Forms.DialogResult.Yes Then
+              "Click No if you wish to attempt manual repair or Backup will not save user setting." & Constants.vbNewLine & "User Path : " & userPath, "Error", MessageBoxButtons.YesNo, MessageBoxIcon.Error) = Windows.Forms.DialogResult.Yes Then
                 File.Delete(filename)
                 Manual.Default.Reload()
             End If
