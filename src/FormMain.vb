@@ -25,7 +25,7 @@ Partial Public Class FormMain
         Dim historyLogFilePath As String = ""
         Dim noErrorflag As Boolean = True
         Dim connstr As String = ""
-        Dim sevenZbdiDbFilecopyToMirror As String
+        Dim sevenZipFileToMirror As String
 
         Try
             Select Case backupType
@@ -124,26 +124,26 @@ Partial Public Class FormMain
                         setFullRecoveryModel(database_field, connstr)
                     End If
                 End If
-                Dim bdiDbFile As String = ""
+                Dim backupFileName As String = ""
                 Try
                     Dim backupDB As New Microsoft.SqlServer.Management.Smo.Backup
 
                     ' SMO takes the bare name, without brackets.
                     backupDB.Database = Replace(Replace(database_field.ToString(), "[", ""), "]", "")
                     If _testing Then
-                        bdiDbFile = backupDB.Database & "-" & strtime & "-" & Mid(backupCnf.BackupType.ToString.ToUpper, 1, 4) & "-Test.bak"
+                        backupFileName = backupDB.Database & "-" & strtime & "-" & Mid(backupCnf.BackupType.ToString.ToUpper, 1, 4) & "-Test.bak"
                     Else
                         If backupType = BackupConfig.BackupTypes.Transaction Then
-                            bdiDbFile = backupDB.Database & "-" & strtime & "-TRAN-Sch.bak"
+                            backupFileName = backupDB.Database & "-" & strtime & "-TRAN-Sch.bak"
                         Else
-                            bdiDbFile = backupDB.Database & "-" & strtime & "-" & Mid(backupCnf.BackupType.ToString.ToUpper, 1, 4) & "-Sch.bak"
+                            backupFileName = backupDB.Database & "-" & strtime & "-" & Mid(backupCnf.BackupType.ToString.ToUpper, 1, 4) & "-Sch.bak"
                         End If
                     End If
 
                     If String.IsNullOrEmpty(backupCnf.Folder) Or Not My.Computer.FileSystem.DirectoryExists(backupCnf.Folder) Then
                         backupCnf.Folder = Utilities.getDefaultBackupPath("Schedule", server.ToString)
                     End If
-                    backupDB.Devices.AddDevice(CheckPath(backupCnf.Folder) & "\" & bdiDbFile, DeviceType.File)
+                    backupDB.Devices.AddDevice(CheckPath(backupCnf.Folder) & "\" & backupFileName, DeviceType.File)
 
                     ' The run type decides the action when the settings say Full. Settings of
                     ' Transaction always give a log backup.
@@ -169,7 +169,7 @@ Partial Public Class FormMain
 
                     ' Reached only when SqlBackup did not throw, so later steps see only files
                     ' that were written.
-                    bakfiles(i) = bdiDbFile
+                    bakfiles(i) = backupFileName
                     i = i + 1
                     backupLogText = backupLogText & backupStatus & " backup Database " & database_field.ToString() & " to " & backupDB.Devices(0).Name & " completed @" & Date.Now.ToString & vbNewLine
 
@@ -182,7 +182,7 @@ Partial Public Class FormMain
                             restoreDbName = restoreDbName.Substring(0, restoreDbName.Length - 2)
                         End If
                         If Not restoreDbName.ToLower.EndsWith("_p") Then
-                            Utilities.RestoreServerDB(connstr.Replace("Master", restoreDbName), restoreDbName, backupCnf.Folder & "\" & bdiDbFile)
+                            Utilities.RestoreServerDB(connstr.Replace("Master", restoreDbName), restoreDbName, backupCnf.Folder & "\" & backupFileName)
                         End If
                     End If
                 Catch ex As Exception
@@ -196,7 +196,7 @@ Partial Public Class FormMain
                 If backupCnf.Verify Then
                     Try
                         Dim restoreDB As New Microsoft.SqlServer.Management.Smo.Restore
-                        restoreDB.Devices.AddDevice(CheckPath(backupCnf.Folder) & "\" & bdiDbFile, DeviceType.File)
+                        restoreDB.Devices.AddDevice(CheckPath(backupCnf.Folder) & "\" & backupFileName, DeviceType.File)
                         restoreDB.PercentCompleteNotification = 10
                         Application.DoEvents()
 
@@ -250,19 +250,19 @@ Partial Public Class FormMain
 
             ' The .7z copy is mirrored when it exists, otherwise the .bak. A file already at the
             ' destination makes Copy throw; this is caught and logged as a mirroring error.
-            For Each bdiDbFilecopyToMirror As String In bakfiles
+            For Each backupFileToMirror As String In bakfiles
                 Try
-                    If IO.File.Exists(CheckPath(backupCnf.Folder) & "\" & bdiDbFilecopyToMirror) Then
-                        sevenZbdiDbFilecopyToMirror = bdiDbFilecopyToMirror.Substring(0, bdiDbFilecopyToMirror.Length - 4) & ".7z"
+                    If IO.File.Exists(CheckPath(backupCnf.Folder) & "\" & backupFileToMirror) Then
+                        sevenZipFileToMirror = backupFileToMirror.Substring(0, backupFileToMirror.Length - 4) & ".7z"
                         If backupCnf.MirrorFolder <> "" Then
                             createDirectory(backupCnf.MirrorFolder)
                             If System.IO.Directory.Exists(backupCnf.MirrorFolder) Then
-                                If IO.File.Exists(CheckPath(backupCnf.Folder) & "\" & sevenZbdiDbFilecopyToMirror) Then
-                                    IO.File.Copy(CheckPath(backupCnf.Folder) & "\" & sevenZbdiDbFilecopyToMirror, CheckPath(backupCnf.MirrorFolder) & "\" & sevenZbdiDbFilecopyToMirror, False)
-                                    backupLogText = backupLogText & "Mirroring first backup file for " & backupStatus & " backup of Database " & bdiDbFilecopyToMirror & " copied to " & backupCnf.MirrorFolder & " completed @ " & Date.Now.ToString & vbNewLine
+                                If IO.File.Exists(CheckPath(backupCnf.Folder) & "\" & sevenZipFileToMirror) Then
+                                    IO.File.Copy(CheckPath(backupCnf.Folder) & "\" & sevenZipFileToMirror, CheckPath(backupCnf.MirrorFolder) & "\" & sevenZipFileToMirror, False)
+                                    backupLogText = backupLogText & "Mirroring first backup file for " & backupStatus & " backup of Database " & backupFileToMirror & " copied to " & backupCnf.MirrorFolder & " completed @ " & Date.Now.ToString & vbNewLine
                                 Else
-                                    IO.File.Copy(CheckPath(backupCnf.Folder) & "\" & bdiDbFilecopyToMirror, CheckPath(backupCnf.MirrorFolder) & "\" & bdiDbFilecopyToMirror, False)
-                                    backupLogText = backupLogText & "Mirroring first backup file for " & backupStatus & " backup of Database " & bdiDbFilecopyToMirror & " copied to " & backupCnf.MirrorFolder & " completed @ " & Date.Now.ToString & vbNewLine
+                                    IO.File.Copy(CheckPath(backupCnf.Folder) & "\" & backupFileToMirror, CheckPath(backupCnf.MirrorFolder) & "\" & backupFileToMirror, False)
+                                    backupLogText = backupLogText & "Mirroring first backup file for " & backupStatus & " backup of Database " & backupFileToMirror & " copied to " & backupCnf.MirrorFolder & " completed @ " & Date.Now.ToString & vbNewLine
                                 End If
                             Else
                                 noErrorflag = False
@@ -276,14 +276,14 @@ Partial Public Class FormMain
 
                             createDirectory(backupCnf.MirrorFolder1)
                             If System.IO.Directory.Exists(backupCnf.MirrorFolder1) Then
-                                If IO.File.Exists(CheckPath(backupCnf.Folder) & "\" & sevenZbdiDbFilecopyToMirror) Then
+                                If IO.File.Exists(CheckPath(backupCnf.Folder) & "\" & sevenZipFileToMirror) Then
                                     ' ThrowException makes a user cancel in the copy dialog raise
                                     ' OperationCanceledException, handled in the Catch below.
-                                    FileIO.FileSystem.CopyFile(CheckPath(backupCnf.Folder) & "\" & sevenZbdiDbFilecopyToMirror, CheckPath(backupCnf.MirrorFolder1) & "\" & sevenZbdiDbFilecopyToMirror, FileIO.UIOption.OnlyErrorDialogs, FileIO.UICancelOption.ThrowException)
-                                    backupLogText = backupLogText & "Mirroring second backup file for " & backupStatus & " backup of Database " & bdiDbFilecopyToMirror & " copied to " & backupCnf.MirrorFolder1 & " completed @ " & Date.Now.ToString & vbNewLine
+                                    FileIO.FileSystem.CopyFile(CheckPath(backupCnf.Folder) & "\" & sevenZipFileToMirror, CheckPath(backupCnf.MirrorFolder1) & "\" & sevenZipFileToMirror, FileIO.UIOption.OnlyErrorDialogs, FileIO.UICancelOption.ThrowException)
+                                    backupLogText = backupLogText & "Mirroring second backup file for " & backupStatus & " backup of Database " & backupFileToMirror & " copied to " & backupCnf.MirrorFolder1 & " completed @ " & Date.Now.ToString & vbNewLine
                                 Else
-                                    FileIO.FileSystem.CopyFile(CheckPath(backupCnf.Folder) & "\" & bdiDbFilecopyToMirror, CheckPath(backupCnf.MirrorFolder1) & "\" & bdiDbFilecopyToMirror, FileIO.UIOption.OnlyErrorDialogs, FileIO.UICancelOption.ThrowException)
-                                    backupLogText = backupLogText & "Mirroring second backup file for " & backupStatus & " backup of Database " & bdiDbFilecopyToMirror & " copied to " & backupCnf.MirrorFolder1 & " completed @ " & Date.Now.ToString & vbNewLine
+                                    FileIO.FileSystem.CopyFile(CheckPath(backupCnf.Folder) & "\" & backupFileToMirror, CheckPath(backupCnf.MirrorFolder1) & "\" & backupFileToMirror, FileIO.UIOption.OnlyErrorDialogs, FileIO.UICancelOption.ThrowException)
+                                    backupLogText = backupLogText & "Mirroring second backup file for " & backupStatus & " backup of Database " & backupFileToMirror & " copied to " & backupCnf.MirrorFolder1 & " completed @ " & Date.Now.ToString & vbNewLine
                                 End If
                             Else
                                 noErrorflag = False
@@ -292,14 +292,14 @@ Partial Public Class FormMain
                         End If
                     Else
                         noErrorflag = False
-                        backupLogText = backupLogText & "Skipping mirroring as file " & CheckPath(backupCnf.Folder) & "\" & bdiDbFilecopyToMirror & " could not be found." & vbNewLine
+                        backupLogText = backupLogText & "Skipping mirroring as file " & CheckPath(backupCnf.Folder) & "\" & backupFileToMirror & " could not be found." & vbNewLine
                     End If
                 Catch ex As Exception
                     noErrorflag = False
                     If TypeOf ex Is OperationCanceledException Then
-                        backupLogText = backupLogText & "Cancelled mirroring the backup file for " & backupStatus & " backup of Database " & bdiDbFilecopyToMirror & " by user/system request, Error: " & If(ex.InnerException, ex).Message.ToString & " @" & Date.Now.ToString & vbNewLine
+                        backupLogText = backupLogText & "Cancelled mirroring the backup file for " & backupStatus & " backup of Database " & backupFileToMirror & " by user/system request, Error: " & If(ex.InnerException, ex).Message.ToString & " @" & Date.Now.ToString & vbNewLine
                     Else
-                        backupLogText = backupLogText & "Error while mirroring the backup file for " & backupStatus & " backup of Database " & bdiDbFilecopyToMirror & ", Error: " & If(ex.InnerException, ex).Message.ToString & " @" & Date.Now.ToString & vbNewLine
+                        backupLogText = backupLogText & "Error while mirroring the backup file for " & backupStatus & " backup of Database " & backupFileToMirror & ", Error: " & If(ex.InnerException, ex).Message.ToString & " @" & Date.Now.ToString & vbNewLine
                     End If
                 End Try
                 backupLogText = backupLogText & vbNewLine
