@@ -422,13 +422,13 @@ Partial Public Class FormMain
 
         ' Databases saved in the loaded settings are checked as well as the ones passed in, so the
         ' two sets add up.
-        For Each _restore As String In bkConfig.Databases
+        For Each _savedDatabase As String In bkConfig.Databases
             For x As Integer = 0 To Me.CheckedListBoxDataBases.Items.Count - 1
-                If Me.CheckedListBoxDataBases.Items(x).ToString.ToLower = "[" & _restore.ToLower & "]" Then
+                If Me.CheckedListBoxDataBases.Items(x).ToString.ToLower = "[" & _savedDatabase.ToLower & "]" Then
                     Me.CheckedListBoxDataBases.SetItemChecked(x, True)
                 End If
             Next x
-        Next _restore
+        Next _savedDatabase
 
         ' The connection string is kept after disconnecting, because the folder browse and backup
         ' status lookups use it later.
