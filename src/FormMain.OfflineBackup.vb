@@ -78,7 +78,7 @@ Partial Public Class FormMain
             ' split into two entries.
             dbList = dbList.Substring(0, dbList.Length - 1)
             Dim dbs() As String = dbList.Split(",")
-            Dim strDBS As String = Nothing
+            Dim copiedMdfFiles As String = Nothing
 
             'Iterate each db and create the offline copy
             For Each db In dbs
@@ -150,7 +150,7 @@ Partial Public Class FormMain
 
                     ' The trailing comma makes the split at the mirror step end with an empty
                     ' entry, which the IsNullOrEmpty checks there skip.
-                    strDBS += MDFFileName.ToString + ","
+                    copiedMdfFiles += MDFFileName + ","
 
                     flagDbCopied = True
 
@@ -185,7 +185,7 @@ Partial Public Class FormMain
 
                 ' Entries are bare file names; they are joined with the backup folder and each
                 ' mirror folder below.
-                Dim listOfOffLineMdfFiles() As String = strDBS.Split(",")
+                Dim listOfOffLineMdfFiles() As String = copiedMdfFiles.Split(",")
                 Dim copyFiles As String = Nothing
 
                 Dim sourceFile As String
