@@ -66,7 +66,7 @@ Public Class Crypto
         Public Shared ReadOnly CALG_RC2 As UInteger = ALG_CLASS_DATA_ENCRYPT Or ALG_TYPE_BLOCK Or ALG_SID_RC2
         Public Shared ReadOnly CALG_RC4 As UInteger = ALG_CLASS_DATA_ENCRYPT Or ALG_TYPE_STREAM Or ALG_SID_RC4
     End Class
-    Public Shared Function Encrypt(passphrase As [String], data As Byte()) As Byte()
+    Public Shared Function Encrypt(passphrase As String, data As Byte()) As Byte()
         Dim result As Byte() = Nothing
         Dim hProv As IntPtr = IntPtr.Zero
         Dim hKey As IntPtr = IntPtr.Zero
@@ -77,8 +77,8 @@ Public Class Crypto
             End If
             ' Create a session key based on the passphrase.
             hKey = GetCryptoKey(hProv, passphrase)
-            Dim dataLen As [UInt32] = CType(data.Length, UInteger)
-            Dim bufferLen As [UInt32] = CType(data.Length, UInteger)
+            Dim dataLen As UInteger = CType(data.Length, UInteger)
+            Dim bufferLen As UInteger = CType(data.Length, UInteger)
             ' Encrypt the data.
             If Not WinApi.CryptEncrypt(hKey, IntPtr.Zero, True, 0, Nothing, dataLen, bufferLen) Then
                 Failed("CryptEncrypt")
@@ -103,7 +103,7 @@ Public Class Crypto
     End Function
 
 
-    Public Shared Function Decrypt(passphrase As [String], data As Byte()) As Byte()
+    Public Shared Function Decrypt(passphrase As String, data As Byte()) As Byte()
         Dim result As Byte() = Nothing
         Dim workData As Byte() = TryCast(data.Clone(), Byte())
         Dim hProv As IntPtr = IntPtr.Zero
@@ -114,7 +114,7 @@ Public Class Crypto
             End If
             ' Create a session key based on the passphrase. 
             hKey = GetCryptoKey(hProv, passphrase)
-            Dim dataLen As [UInt32] = CType(workData.Length, UInteger)
+            Dim dataLen As UInteger = CType(workData.Length, UInteger)
             If Not WinApi.CryptDecrypt(hKey, IntPtr.Zero, True, 0, workData, dataLen) Then
                 Failed("CryptDecrypt")
             End If
@@ -132,7 +132,7 @@ Public Class Crypto
     End Function
 
 
-    Private Shared Function GetCryptoKey(hProv As IntPtr, passphrase As [String]) As IntPtr
+    Private Shared Function GetCryptoKey(hProv As IntPtr, passphrase As String) As IntPtr
         Dim hBaseData As IntPtr = IntPtr.Zero
         Dim hKey As IntPtr = IntPtr.Zero
         Try
@@ -155,7 +155,7 @@ Public Class Crypto
         End Try
         Return hKey
     End Function
-    Private Shared Sub Failed(command As [String])
+    Private Shared Sub Failed(command As String)
         Dim lastError As UInteger = CUInt(Marshal.GetLastWin32Error() And &HFFFFFFFFL)
         Dim buf As New StringBuilder(500)
         Try
